@@ -89,7 +89,7 @@ Public Class frmCount
     End Sub
     Private Sub addStr(ByVal str As String)
         Dim RS As New strData()
-        RS.frameNum = frameNum
+        RS.frameNum = txtFrameNo.Text
         RS.vehNo = vehNo
         ' The time recorded is the one last shown in txtTime, converted from text.
         RS.vidTime = txtTime.Text
@@ -122,7 +122,7 @@ Public Class frmCount
             TotFrames = CInt(capturez.GetCaptureProperty(CAP_PROP.CV_CAP_PROP_FRAME_COUNT))
             txtTotFrames.Text = TotFrames
             txtBoxes()
-            If System.IO.File.Exists(stringMain & "cfk") Then
+            If System.IO.File.Exists(stringMain & "cfk") AndAlso FileLen(stringMain & "cfk") > 0 Then
                 Dim Str As New System.IO.StreamReader(stringMain & "cfk")
                 Dim lines() As String
                 Dim fields() As String
@@ -271,7 +271,7 @@ Public Class frmCount
             End Select
         Next
         System.IO.File.AppendAllText(SaveFileDialog1.FileName, "Auto, Bike, Car, Bus, Heavy, Multi Axle" & vbCrLf & auto & "," & bike & "," & car & "," & bus & "," & heavy & "," & multi)
-        Diagnostics.Process.Start(SaveFileDialog1.FileName)
+        Diagnostics.Process.Start("xdg-open", SaveFileDialog1.FileName)
     End Sub
     Private Sub cmdPause_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdPause.GotFocus
         ' Moving focus off the button means Space is handled only by the form's key handler and

@@ -83,6 +83,18 @@ Friend Module Desktop
         Next
     End Sub
 
+    ''' <summary>Shows a tool, runs body and closes the tool again if body left it open.</summary>
+    Sub WithForm(ByVal form As Form, ByVal body As Action)
+        form.Show()
+        Try
+            body()
+        Finally
+            If Not form.IsDisposed Then
+                form.Close()
+            End If
+        End Try
+    End Sub
+
     ''' <summary>Calls a control's protected On... method, as the window system does for a user.</summary>
     Sub Raise(ByVal target As Object, ByVal method As String, ByVal args As EventArgs)
         Try
@@ -129,6 +141,10 @@ Friend Module Desktop
     End Function
 
     Function SessionFile(ByVal video As String, ByVal extension As String) As String
-        Return IO.Path.ChangeExtension(video, extension)
+        Return IO.File.ReadAllText(IO.Path.ChangeExtension(video, extension))
+    End Function
+
+    Function IsMarked(ByVal picture As PictureBox, ByVal x As Integer, ByVal y As Integer) As Boolean
+        Return CType(picture.Image, Bitmap).GetPixel(x, y).ToArgb() = Color.GreenYellow.ToArgb()
     End Function
 End Module
