@@ -598,7 +598,7 @@ Public Class frmspeedextrnew
 
 
         File.AppendAllText(SaveFileDialog1.FileName, "Veh No, Frame No, Start Time(s), End Time(s), Veh Type, Speed(m/s)" & vbNewLine & builder.ToString())
-        Process.Start(SaveFileDialog1.FileName)
+        Process.Start("xdg-open", SaveFileDialog1.FileName)
 
     End Sub
 

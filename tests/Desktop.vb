@@ -108,6 +108,18 @@ Friend Module Desktop
         Raise(form, "OnKeyDown", New KeyEventArgs(key))
     End Sub
 
+    ''' <summary>Four calibration corners, as the forms store them, that fit a camera for "20,10".</summary>
+    ReadOnly Corners As Point() = {New Point(877, 164), New Point(1232, 184), New Point(865, 27), New Point(1087, 35)}
+
+    ''' <summary>Clicks the four corners, answers "L,B" and returns the messages shown.</summary>
+    Function Calibrate(ByVal picture As PictureBox, ByVal lengthBreadth As String) As List(Of String)
+        Return Answering({lengthBreadth}, Sub()
+                                              For Each corner As Point In Corners
+                                                  ClickAt(picture, corner.X, corner.Y)
+                                              Next
+                                          End Sub)
+    End Function
+
     ''' <summary>Clicks the picture with the cursor where the form stores (x, y): 23 px below.</summary>
     Sub ClickAt(ByVal picture As PictureBox, ByVal x As Integer, ByVal y As Integer)
         Cursor.Position = New Point(x, y + 23)
