@@ -541,7 +541,7 @@ Public Class frmTrajExtr
 
     Private Sub cmdGoTo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdGoTo.Click
         Dim time As Double = InputBox("Enter the seek time of video in Seconds", "Time")
-        If time * FrameRate > capturez.GetCaptureProperty(Emgu.CV.CvEnum.CAP_PROP.CV_CAP_PROP_FRAME_COUNT) Then
+        If time * capturez.GetCaptureProperty(Emgu.CV.CvEnum.CAP_PROP.CV_CAP_PROP_FPS) > capturez.GetCaptureProperty(Emgu.CV.CvEnum.CAP_PROP.CV_CAP_PROP_FRAME_COUNT) Then
             MsgBox("Entered value greater than the length of video", MsgBoxStyle.OkOnly, "Error")
             Exit Sub
         End If
@@ -580,7 +580,7 @@ Public Class frmTrajExtr
 
 
                 ' Opens the CSV in the program registered for it.
-                Process.Start(FileName)
+                Process.Start("xdg-open", FileName)
 
 
             Catch

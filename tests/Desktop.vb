@@ -75,6 +75,9 @@ Friend Module Desktop
             If message IsNot Nothing Then
                 messages.Add(CStr(message.GetValue(dialog)))
                 dialog.DialogResult = DialogResult.OK
+            ElseIf pending.Count = 0 Then
+                messages.Add("unanswered: " & dialog.Text)
+                dialog.DialogResult = DialogResult.Cancel
             Else
                 Dim entry As Control = dialog.Controls.Cast(Of Control)().First(Function(c) TypeOf c Is TextBox OrElse (TypeOf c Is ComboBox AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown))
                 entry.Text = pending.Dequeue()

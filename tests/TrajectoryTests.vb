@@ -1,0 +1,134 @@
+Imports Speed_Extraction
+
+Public Class TrajectoryTests
+    Private Const Fitted As String = "Click on the vehicles to be tracked to obtain their real world coordinates"
+    Private Const Corners As String = "1,1,0.04,,877,164" & vbCrLf & "1,1,0.04,,1232,184" & vbCrLf & "1,1,0.04,,865,27" & vbCrLf & "1,1,0.04,,1087,35" & vbCrLf
+
+    ''' <summary>
+    ''' Shows the Trajectory Extractor, opens the video answering the accuracy, runs body with the
+    ''' messages shown on opening, closes.
+    ''' </summary>
+    Private Shared Sub Tracking(ByVal video As String, ByVal accuracy As String(), ByVal body As Action(Of frmTrajExtr, List(Of String)))
+        OnUi(Sub()
+                 Dim traj As frmTrajExtr = Forms.frmTrajExtr
+                 WithForm(traj, Sub() body(traj, Answering(accuracy, Sub() ChooseFile(traj.OpenFileDialog1, video))))
+             End Sub)
+    End Sub
+
+    ''' <summary>Opens with an accuracy of 0.2 s (a step of 5 frames) and calibrates.</summary>
+    Private Shared Sub Calibrated(ByVal video As String, ByVal body As Action(Of frmTrajExtr))
+        Tracking(video, {"0.2"}, Sub(traj, opened)
+                                     Calibrate(traj.PictureBox1, "20,10")
+                                     body(traj)
+                                 End Sub)
+    End Sub
+
+    ''' <summary>J14: the accuracy asked on opening becomes the frame step.</summary>
+    <Fact>
+    Public Sub OpeningAsksTheAccuracyThenTheCalibration()
+        Tracking(NewVideo(), {"0.4"}, Sub(traj, opened)
+                                          Assert.Equal({"Click the 4 calibration points on the image"}, opened)
+                                          Calibrate(traj.PictureBox1, "20,10")
+                                          PressKey(traj, Keys.N)
+                                          Assert.Equal("10", traj.txtFrameNo.Text)
+                                      End Sub)
+    End Sub
+
+    ''' <summary>J15: four clicks and "L,B" give camera parameters; points no camera fits are cleared.</summary>
+    <Fact>
+    Public Sub CalibratingFitsACameraOrClearsThePoints()
+        Tracking(NewVideo(), {"0.2"}, Sub(traj, opened)
+                                          Assert.Equal({"Impossible to calculate camera parameters with the given values.Please click all the coordinates again and enter the values of the rectangle"}, Calibrate(traj.PictureBox1, "10,20"))
+                                          Assert.Equal({Fitted}, Calibrate(traj.PictureBox1, "20,10"))
+                                      End Sub)
+    End Sub
+
+    ''' <summary>J16: a class and a click store the vehicle and step on; Delete, Previous, Next, Save.</summary>
+    <Fact>
+    Public Sub TrackingVehicles()
+        Dim video As String = NewVideo()
+        Calibrated(video, Sub(traj)
+                              Assert.Equal({"Enter Vehicle Type"}, Answering(Sub() ClickAt(traj.PictureBox1, 600, 400)))
+                              PressKey(traj, Keys.C)
+                              ClickAt(traj.PictureBox1, 600, 400)
+                              ClickAt(traj.PictureBox1, 620, 410)
+                              Assert.Equal("10", traj.txtFrameNo.Text)
+                              PressKey(traj, Keys.P)
+                              Assert.Equal("5", traj.txtFrameNo.Text)
+                              Assert.True(IsMarked(traj.PictureBox1, 620, 410))
+                              Assert.False(IsMarked(traj.PictureBox1, 600, 400))
+                              PressKey(traj, Keys.N)
+                              ClickAt(traj.PictureBox1, 640, 420)
+                              PressKey(traj, Keys.D)
+                              Assert.Equal("10", traj.txtFrameNo.Text)
+                              PressKey(traj, Keys.S)
+                              Assert.Equal("2", traj.txtVehNo.Text)
+                          End Sub)
+        Assert.Equal(Corners & "1,0,0,Car,600,400" & vbCrLf & "1,5,0.2,Car,620,410" & vbCrLf & "5" & vbCrLf & "20" & vbCrLf & "10" & vbCrLf, SessionFile(video, "cfg"))
+    End Sub
+
+    ''' <summary>J17: Go To seeks to a time and refuses one past the end of the video.</summary>
+    <Fact>
+    Public Sub GoToTime()
+        Calibrated(NewVideo(), Sub(traj)
+                                   Assert.Empty(Answering({"2"}, Sub() PressKey(traj, Keys.G)))
+                                   Assert.Equal({"50", "2"}, {traj.txtFrameNo.Text, traj.txtTime.Text})
+                                   Assert.Equal({"Entered value greater than the length of video"}, Answering({"10"}, Sub() PressKey(traj, Keys.G)))
+                                   Assert.Equal("50", traj.txtFrameNo.Text)
+                               End Sub)
+    End Sub
+
+    ''' <summary>J18: every click is exported with its real-world X and Y from the fitted camera.</summary>
+    <Fact>
+    Public Sub ExportDataGivesRealWorldCoordinates()
+        Dim video As String = NewVideo()
+        Dim csv As String = IO.Path.ChangeExtension(video, "csv")
+        Calibrated(video, Sub(traj)
+                              PressKey(traj, Keys.B)
+                              ClickAt(traj.PictureBox1, 1000, 100)
+                              Assert.Equal({Fitted}, Answering({csv}, Sub() traj.cmdExport.PerformClick()))
+                          End Sub)
+        Dim rows As String() = SessionFile(video, "csv").Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.Equal("Vehicle No., Frame No, Time (s), Vehicle Type,  X (m), Y (m)", rows(0))
+        Assert.Equal(6, rows.Length)
+        Assert.All(rows.Skip(1).Take(4), Sub(row) Assert.StartsWith("1,1,0.04,,", row))
+        Assert.StartsWith("1,0,0,Bike,", rows(5))
+        ' The fitted camera puts corners 0 and 1 on one line and corner 2 the breadth away.
+        Dim y As Double() = rows.Skip(1).Select(Function(row) Double.Parse(row.Split(","c)(5))).ToArray()
+        Assert.Equal(y(0), y(1), 6)
+        Assert.Equal(10, y(0) - y(2), 6)
+        Assert.Equal(10, y(1) - y(3), 6)
+        Assert.All(rows.Skip(1), Sub(row) Assert.False(Double.IsNaN(Double.Parse(row.Split(","c)(4)))))
+    End Sub
+
+    ''' <summary>J19: closing keeps points, step, L and B; opening again restores them and clicking goes on.</summary>
+    <Fact>
+    Public Sub ReopeningResumesTheSession()
+        Dim video As String = NewVideo()
+        Calibrated(video, Sub(traj)
+                              PressKey(traj, Keys.U)
+                              ClickAt(traj.PictureBox1, 600, 400)
+                              PressKey(traj, Keys.S)
+                          End Sub)
+        Tracking(video, {}, Sub(traj, opened)
+                                Assert.Equal({"Video calibration completed using earlier calibration pattern. Continue clicking the vehicles"}, opened)
+                                Assert.Equal("2", traj.txtVehNo.Text)
+                                PressKey(traj, Keys.H)
+                                ClickAt(traj.PictureBox1, 700, 450)
+                                Assert.Equal("5", traj.txtFrameNo.Text)
+                            End Sub)
+        Assert.Equal(Corners & "1,0,0,Bus,600,400" & vbCrLf & "2,1,0.04,Heavy,700,450" & vbCrLf & "5" & vbCrLf & "20" & vbCrLf & "10" & vbCrLf, SessionFile(video, "cfg"))
+    End Sub
+
+    <Fact>
+    Public Sub ACalibrationFromTheSpeedExtractorAsksTheAccuracyAgain()
+        Dim video As String = NewVideo()
+        IO.File.WriteAllText(IO.Path.ChangeExtension(video, "cfg"), Corners & "0" & vbCrLf & "20" & vbCrLf & "10" & vbCrLf)
+        Tracking(video, {"0.2"}, Sub(traj, opened)
+                                     Assert.Equal({"Video calibration completed using earlier calibration pattern. Continue clicking the vehicles"}, opened)
+                                     PressKey(traj, Keys.A)
+                                     ClickAt(traj.PictureBox1, 600, 400)
+                                     Assert.Equal("5", traj.txtFrameNo.Text)
+                                 End Sub)
+    End Sub
+End Class
