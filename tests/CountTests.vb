@@ -37,9 +37,7 @@ Public Class CountTests
     <Fact>
     Public Sub PlaybackControls()
         Counting(NewVideo(), Sub(count, opened)
-                                 For press As Integer = 1 To 4
-                                     PressKey(count, Keys.S)
-                                 Next
+                                 PressKey(count, Keys.S, 4)
                                  Assert.Equal(256, count.Timer1.Interval)
                                  count.cmdPause.PerformClick()
                                  Pump(700)
@@ -50,11 +48,7 @@ Public Class CountTests
                                  Pump(200)
                                  Assert.Equal(paused, count.txtFrameNo.Text)
 
-                                 Dim messages As List(Of String) = Answering(Sub()
-                                                                                 For press As Integer = 1 To 9
-                                                                                     PressKey(count, Keys.F)
-                                                                                 Next
-                                                                             End Sub)
+                                 Dim messages As List(Of String) = Answering(Sub() PressKey(count, Keys.F, 9))
                                  Assert.Equal(1, count.Timer1.Interval)
                                  Assert.Equal({"Cannot increase the speed. Limit reached"}, messages)
 

@@ -107,8 +107,10 @@ Friend Module Desktop
         End Try
     End Sub
 
-    Sub PressKey(ByVal form As Form, ByVal key As Keys)
-        Raise(form, "OnKeyDown", New KeyEventArgs(key))
+    Sub PressKey(ByVal form As Form, ByVal key As Keys, Optional ByVal times As Integer = 1)
+        For press As Integer = 1 To times
+            Raise(form, "OnKeyDown", New KeyEventArgs(key))
+        Next
     End Sub
 
     ''' <summary>Four calibration corners, as the forms store them, that fit a camera for "20,10".</summary>

@@ -55,19 +55,13 @@ Public Class SpeedTests
     <Fact>
     Public Sub PlaybackControls()
         Extracting(NewVideo(), Sub(speed, opened)
-                                   For press As Integer = 1 To 4
-                                       PressKey(speed, Keys.S)
-                                   Next
+                                   PressKey(speed, Keys.S, 4)
                                    PressKey(speed, Keys.Space)
                                    Assert.Equal("Pause", speed.cmdPause.Text)
                                    Pump(700)
                                    PressKey(speed, Keys.Space)
                                    Assert.True(CInt(speed.txtFrameNo.Text) > 1)
-                                   Dim messages As List(Of String) = Answering(Sub()
-                                                                                   For press As Integer = 1 To 9
-                                                                                       PressKey(speed, Keys.F)
-                                                                                   Next
-                                                                               End Sub)
+                                   Dim messages As List(Of String) = Answering(Sub() PressKey(speed, Keys.F, 9))
                                    Assert.Equal({"Cannot increase the speed. Limit reached"}, messages)
                                    Assert.Empty(SeekTo(speed, "2"))
                                    Assert.Equal({"50", "2"}, {speed.txtFrameNo.Text, speed.txtTime.Text})
