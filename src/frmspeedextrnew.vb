@@ -654,12 +654,12 @@ Public Class frmspeedextrnew
         (V(2) - V(3)) * (U(0) - U(1))))
 
 
-        Dim temp1 As Double = U(0) * (U(1) + x) * (U(2) + x) - U(2) * (U(0) + x) * (U(1) + x) - _
+        Dim temp3 As Double = (U(0) - U(1)) * x / (V(0) * U(1) - V(1) * U(0) + (V(0) - V(1)) * x)
+
+        Dim temp1 As Double = (U(0) * (U(1) + x) * (U(2) + x) - U(2) * (U(0) + x) * (U(1) + x)) / temp3 - _
                (V(0) * (U(1) + x) * (U(2) + x) - V(2) * (U(0) + x) * (U(1) + x))
 
         Dim temp2 As Double = U(0) * (U(1) + x) * (U(2) + x) - U(1) * (U(0) + x) * (U(2) + x)
-
-        Dim temp3 As Double = (U(0) - U(1)) * x / (V(0) * U(1) - V(1) * U(0) + (V(0) - V(1)) * x)
 
         Dim temp4 As Double = V(0) * (U(1) + x) * (U(2) + x) - V(1) * (U(0) + x) * (U(2) + x)
 

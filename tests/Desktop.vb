@@ -114,7 +114,7 @@ Friend Module Desktop
     End Sub
 
     ''' <summary>Four calibration corners, as the forms store them, that fit a camera for "20,10".</summary>
-    ReadOnly Corners As Point() = {New Point(877, 164), New Point(1232, 184), New Point(865, 27), New Point(1087, 35)}
+    ReadOnly Corners As Point() = {New Point(573, 365), New Point(289, 417), New Point(784, 494), New Point(448, 586)}
 
     ''' <summary>Clicks the four corners, answers "L,B" and returns the messages shown.</summary>
     Function Calibrate(ByVal picture As PictureBox, ByVal lengthBreadth As String) As List(Of String)

@@ -2,7 +2,7 @@ Imports Speed_Extraction
 
 Public Class TrajectoryTests
     Private Const Fitted As String = "Click on the vehicles to be tracked to obtain their real world coordinates"
-    Private Const Corners As String = "1,1,0.04,,877,164" & vbCrLf & "1,1,0.04,,1232,184" & vbCrLf & "1,1,0.04,,865,27" & vbCrLf & "1,1,0.04,,1087,35" & vbCrLf
+    Private Const Corners As String = "1,1,0.04,,573,365" & vbCrLf & "1,1,0.04,,289,417" & vbCrLf & "1,1,0.04,,784,494" & vbCrLf & "1,1,0.04,,448,586" & vbCrLf
 
     ''' <summary>
     ''' Shows the Trajectory Extractor, opens the video answering the accuracy, runs body with the
@@ -93,12 +93,10 @@ Public Class TrajectoryTests
         Assert.Equal(6, rows.Length)
         Assert.All(rows.Skip(1).Take(4), Sub(row) Assert.StartsWith("1,1,0.04,,", row))
         Assert.StartsWith("1,0,0,Bike,", rows(5))
-        ' The fitted camera puts corners 0 and 1 on one line and corner 2 the breadth away.
-        Dim y As Double() = rows.Skip(1).Select(Function(row) Double.Parse(row.Split(","c)(5))).ToArray()
-        Assert.Equal(y(0), y(1), 6)
-        Assert.Equal(10, y(0) - y(2), 6)
-        Assert.Equal(10, y(1) - y(3), 6)
-        Assert.All(rows.Skip(1), Sub(row) Assert.False(Double.IsNaN(Double.Parse(row.Split(","c)(4)))))
+        ' The fitted camera gives back the clicked rectangle: sides L and B, and its diagonal.
+        Dim corner As Double()() = rows.Skip(1).Take(4).Select(Function(row) row.Split(","c).Skip(4).Select(AddressOf Double.Parse).ToArray()).ToArray()
+        Dim apart As Func(Of Integer, Integer, Double) = Function(a, b) Math.Sqrt((corner(a)(0) - corner(b)(0)) ^ 2 + (corner(a)(1) - corner(b)(1)) ^ 2)
+        Assert.Equal({20.0, 10.0, 10.0, 20.0, 22.361}, {apart(0, 1), apart(0, 2), apart(1, 3), apart(2, 3), apart(0, 3)}.Select(Function(d) Math.Round(d, 3)))
     End Sub
 
     ''' <summary>J19: closing keeps points, step, L and B; opening again restores them and clicking goes on.</summary>
