@@ -102,7 +102,7 @@ Namespace Emgu.CV
             If position >= frameCount Then
                 Return Nothing
             End If
-            Dim data As Byte() = Run("ffmpeg", "-v error -i """ & fileName & """ -vf ""select=eq(n\," & position & ")"" -frames:v 1 -f rawvideo -pix_fmt bgr24 -")
+            Dim data As Byte() = Run("ffmpeg", "-v error -ss " & ((position - 0.5) / fps).ToString(Globalization.CultureInfo.InvariantCulture) & " -i """ & fileName & """ -frames:v 1 -f rawvideo -pix_fmt bgr24 -")
             Dim rowLength As Integer = width * 3
             If data.Length < rowLength * height Then
                 Return Nothing
