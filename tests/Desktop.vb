@@ -116,6 +116,9 @@ Friend Module Desktop
     ''' <summary>Four calibration corners, as the forms store them, that fit a camera for "20,10".</summary>
     ReadOnly Corners As Point() = {New Point(573, 365), New Point(289, 417), New Point(784, 494), New Point(448, 586)}
 
+    ''' <summary>The same corners as the .cfg stores them, clicked on frame 1.</summary>
+    Friend ReadOnly CornerRows As String = String.Concat(Corners.Select(Function(corner) "1,1,0.04,," & corner.X & "," & corner.Y & vbCrLf))
+
     ''' <summary>Clicks the four corners, answers "L,B" and returns the messages shown.</summary>
     Function Calibrate(ByVal picture As PictureBox, ByVal lengthBreadth As String) As List(Of String)
         Return Answering({lengthBreadth}, Sub()

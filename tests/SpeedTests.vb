@@ -104,7 +104,7 @@ Public Class SpeedTests
     Public Sub ReopeningResumesTheSession()
         Dim video As String = NewVideo()
         Extracting(video, Sub(speed, opened) OneVehicle(speed))
-        Assert.Equal("1,1,0.04,,573,365" & vbCrLf & "1,1,0.04,,289,417" & vbCrLf & "1,1,0.04,,784,494" & vbCrLf & "1,1,0.04,,448,586" & vbCrLf & "0" & vbCrLf & "20" & vbCrLf & "10" & vbCrLf, SessionFile(video, "cfg"))
+        Assert.Equal(CornerRows & "0" & vbCrLf & "20" & vbCrLf & "10" & vbCrLf, SessionFile(video, "cfg"))
         Extracting(video, Sub(speed, opened)
                               Assert.Equal({"Video calibration completed using earlier calibration pattern. Continue the speed extraction"}, opened)
                               Assert.Equal("2", speed.txtVehNo.Text)
@@ -118,7 +118,7 @@ Public Class SpeedTests
     <Fact>
     Public Sub AnExistingCalibrationIsUsedAndKept()
         Dim video As String = NewVideo()
-        Dim calibration As String = "1,1,0.04,,573,365" & vbCrLf & "1,1,0.04,,289,417" & vbCrLf & "1,1,0.04,,784,494" & vbCrLf & "1,1,0.04,,448,586" & vbCrLf & "5" & vbCrLf & "30" & vbCrLf & "10" & vbCrLf
+        Dim calibration As String = CornerRows & "5" & vbCrLf & "30" & vbCrLf & "10" & vbCrLf
         IO.File.WriteAllText(IO.Path.ChangeExtension(video, "cfg"), calibration)
         Extracting(video, Sub(speed, opened)
                               PressKey(speed, Keys.A)

@@ -2,7 +2,6 @@ Imports Speed_Extraction
 
 Public Class TrajectoryTests
     Private Const Fitted As String = "Click on the vehicles to be tracked to obtain their real world coordinates"
-    Private Const Corners As String = "1,1,0.04,,573,365" & vbCrLf & "1,1,0.04,,289,417" & vbCrLf & "1,1,0.04,,784,494" & vbCrLf & "1,1,0.04,,448,586" & vbCrLf
 
     ''' <summary>
     ''' Shows the Trajectory Extractor, opens the video answering the accuracy, runs body with the
@@ -64,7 +63,7 @@ Public Class TrajectoryTests
                               PressKey(traj, Keys.S)
                               Assert.Equal("2", traj.txtVehNo.Text)
                           End Sub)
-        Assert.Equal(Corners & "1,0,0,Car,600,400" & vbCrLf & "1,5,0.2,Car,620,410" & vbCrLf & "5" & vbCrLf & "20" & vbCrLf & "10" & vbCrLf, SessionFile(video, "cfg"))
+        Assert.Equal(CornerRows & "1,0,0,Car,600,400" & vbCrLf & "1,5,0.2,Car,620,410" & vbCrLf & "5" & vbCrLf & "20" & vbCrLf & "10" & vbCrLf, SessionFile(video, "cfg"))
     End Sub
 
     ''' <summary>J17: Go To seeks to a time and refuses one past the end of the video.</summary>
@@ -115,13 +114,13 @@ Public Class TrajectoryTests
                                 ClickAt(traj.PictureBox1, 700, 450)
                                 Assert.Equal("5", traj.txtFrameNo.Text)
                             End Sub)
-        Assert.Equal(Corners & "1,0,0,Bus,600,400" & vbCrLf & "2,1,0.04,Heavy,700,450" & vbCrLf & "5" & vbCrLf & "20" & vbCrLf & "10" & vbCrLf, SessionFile(video, "cfg"))
+        Assert.Equal(CornerRows & "1,0,0,Bus,600,400" & vbCrLf & "2,1,0.04,Heavy,700,450" & vbCrLf & "5" & vbCrLf & "20" & vbCrLf & "10" & vbCrLf, SessionFile(video, "cfg"))
     End Sub
 
     <Fact>
     Public Sub ACalibrationFromTheSpeedExtractorAsksTheAccuracyAgain()
         Dim video As String = NewVideo()
-        IO.File.WriteAllText(IO.Path.ChangeExtension(video, "cfg"), Corners & "0" & vbCrLf & "20" & vbCrLf & "10" & vbCrLf)
+        IO.File.WriteAllText(IO.Path.ChangeExtension(video, "cfg"), CornerRows & "0" & vbCrLf & "20" & vbCrLf & "10" & vbCrLf)
         Tracking(video, {"0.2"}, Sub(traj, opened)
                                      Assert.Equal({"Video calibration completed using earlier calibration pattern. Continue clicking the vehicles"}, opened)
                                      PressKey(traj, Keys.A)
