@@ -197,9 +197,9 @@ Public Class frmCount
         Dim tmpBMP As New Bitmap(img1.ToBitmap)
         If y <> 0 Then
             For x As Integer = 0 To 1279
-                ' The reference line is a 4-pixel band from y-2 to y+1. A y of 0 means no line has
-                ' been marked.
-                For yz As Integer = y - 2 To y + 1
+                ' The reference line is a 4-pixel band from y-2 to y+1, cut at the bitmap's edges. A
+                ' y of 0 means no line has been marked.
+                For yz As Integer = Math.Max(y - 2, 0) To Math.Min(y + 1, 719)
                     tmpBMP.SetPixel(x, yz, Color.GreenYellow)
                 Next
             Next
@@ -221,8 +221,8 @@ Public Class frmCount
         interval = Val(Timer1.Interval)
     End Sub
     Private Sub PictureBox1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles PictureBox1.Click
-        ' MousePosition is in screen coordinates, not PictureBox coordinates.
-        y = MousePosition.Y - 23
+        ' MousePosition is in screen coordinates, so it is turned into PictureBox coordinates.
+        y = PictureBox1.PointToClient(MousePosition).Y
         pctBoxDisplay()
 
     End Sub

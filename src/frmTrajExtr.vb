@@ -268,10 +268,9 @@ Public Class frmTrajExtr
         data.vidTime = txtTime.Text
         data.vehType = lstVehType.Text
 
-        data.x = Windows.Forms.Control.MousePosition.X
-        ' MousePosition is in screen coordinates, shifted by a fixed 23 pixels on Y, so the stored
-        ' points depend on where the window sits on screen.
-        data.y = Windows.Forms.Control.MousePosition.Y - 23
+        data.x = PictureBox1.PointToClient(Windows.Forms.Control.MousePosition).X
+        ' MousePosition is in screen coordinates, so it is turned into PictureBox1's own.
+        data.y = PictureBox1.PointToClient(Windows.Forms.Control.MousePosition).Y
 
         dynArray.Add(data)
     End Sub
@@ -432,16 +431,15 @@ Public Class frmTrajExtr
                 sbz = s.ToString
                 stringz = Split(sbz, ",")
                 ' Only clicks stored for the target frame are marked. The marker is a 4 by 6 pixel
-                ' block ending at the click, and SetPixel throws if it falls outside the 1280x720
-                ' bitmap, for example when x is below 3.
+                ' block ending at the click, cut at the bitmap's edges.
                 If Val(stringz(1)) = clrframeNum Then
-                    Dim x_locz As Double = Val(stringz(4)) - 3
+                    Dim x_locz As Double = Math.Max(Val(stringz(4)) - 3, 0)
                     Dim xlimz As Double = Val(stringz(4))
                     Dim y_locz As Double
                     Dim ylimz As Double
                     For x_locz = x_locz To xlimz
 
-                        y_locz = Val(stringz(5)) - 5
+                        y_locz = Math.Max(Val(stringz(5)) - 5, 0)
                         ylimz = Val(stringz(5))
                         For y_locz = y_locz To ylimz
 
@@ -471,13 +469,13 @@ Public Class frmTrajExtr
                 sbz = s.ToString
                 stringz = Split(sbz, ",")
                 If Val(stringz(1)) = clrframeNum Then
-                    Dim x_locz As Double = Val(stringz(4)) - 3
+                    Dim x_locz As Double = Math.Max(Val(stringz(4)) - 3, 0)
                     Dim xlimz As Double = Val(stringz(4))
                     Dim y_locz As Double
                     Dim ylimz As Double
                     For x_locz = x_locz To xlimz
 
-                        y_locz = Val(stringz(5)) - 5
+                        y_locz = Math.Max(Val(stringz(5)) - 5, 0)
                         ylimz = Val(stringz(5))
                         For y_locz = y_locz To ylimz
 

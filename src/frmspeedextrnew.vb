@@ -384,10 +384,9 @@ Public Class frmspeedextrnew
     Private Sub xy()
         Dim xyStructure As New strData
 
-        ' Uses the screen cursor position shifted up 23 pixels rather than the click point inside
-        ' PictureBox1. Stored points therefore depend on where the window sits on screen.
-        Dim pctBoxX As Double = MousePosition.X
-        Dim pctBoxY As Double = MousePosition.Y - 23
+        ' The screen cursor position is turned into the click point inside PictureBox1.
+        Dim pctBoxX As Double = PictureBox1.PointToClient(MousePosition).X
+        Dim pctBoxY As Double = PictureBox1.PointToClient(MousePosition).Y
 
 
         xyStructure.frameNum = frameNum
@@ -487,12 +486,12 @@ Public Class frmspeedextrnew
             If Val(array(1)) = clrframeNum Then
                 Dim xarray As Array
                 xarray = Split(vp.ToString(), ",")
-                ' Marks each point with a 4 by 6 pixel block ending at the point. Only points
-                ' whose frame equals clrframeNum are marked.
-                Dim k As Double = Val(xarray(4)) - 3
+                ' Marks each point with a 4 by 6 pixel block ending at the point, cut at the
+                ' bitmap's edges. Only points whose frame equals clrframeNum are marked.
+                Dim k As Double = Max(Val(xarray(4)) - 3, 0)
                 Dim mn As Double = Val(xarray(4))
                 While k <= mn
-                    Dim l As Double = Val(xarray(5)) - 5
+                    Dim l As Double = Max(Val(xarray(5)) - 5, 0)
 
                     Dim mx As Double = Val(xarray(5))
 

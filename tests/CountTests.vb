@@ -61,14 +61,15 @@ Public Class CountTests
     <Fact>
     Public Sub ClickDrawsTheReferenceLine()
         Counting(NewVideo(), Sub(count, opened)
+                                 ClickAt(count.PictureBox1, 640, 1)
+                                 Assert.True(IsMarked(count.PictureBox1, 640, 0))
                                  ClickAt(count.PictureBox1, 640, 300)
                                  Assert.True(IsMarked(count.PictureBox1, 640, 300))
                                  count.Timer1.Interval = 256
                                  count.cmdPause.PerformClick()
                                  Pump(300)
                                  count.cmdPause.PerformClick()
-                                 Assert.True(IsMarked(count.PictureBox1, 5, 299))
-                                 Assert.False(IsMarked(count.PictureBox1, 5, 310))
+                                 Assert.Equal({False, True, True, False}, {297, 298, 301, 302}.Select(Function(row) IsMarked(count.PictureBox1, 5, row)))
                              End Sub)
     End Sub
 

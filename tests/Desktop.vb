@@ -128,9 +128,9 @@ Friend Module Desktop
                                           End Sub)
     End Function
 
-    ''' <summary>Clicks the picture with the cursor where the form stores (x, y): 23 px below.</summary>
+    ''' <summary>Clicks the picture at (x, y) of its own area, wherever its window is.</summary>
     Sub ClickAt(ByVal picture As PictureBox, ByVal x As Integer, ByVal y As Integer)
-        Cursor.Position = New Point(x, y + 23)
+        Cursor.Position = picture.PointToScreen(New Point(x, y))
         Raise(picture, "OnClick", EventArgs.Empty)
     End Sub
 

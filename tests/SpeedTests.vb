@@ -30,6 +30,8 @@ Public Class SpeedTests
         Extracting(NewVideo(), Sub(speed, opened)
                                    Assert.Equal({"Click the 4 calibration points on the image"}, opened)
                                    Assert.Equal({"1", "100"}, {speed.txtFrameNo.Text, speed.txtTotFrames.Text})
+                                   ClickAt(speed.PictureBox1, 1, 2)
+                                   Assert.True(IsMarked(speed.PictureBox1, 0, 0))
                                End Sub)
     End Sub
 
