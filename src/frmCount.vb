@@ -17,7 +17,7 @@ Public Class frmCount
         Overrides Function ToString() As String
             ' This comma-separated layout is both the .cfk line format read back on open and the
             ' format export splits on (field 3 is the class). Changing it breaks both.
-            Return vehNo & "," & frameNum & "," & vidTime & "," & vehType
+            Return vehNo & "," & frameNum & "," & vidTime.ToString(Globalization.CultureInfo.InvariantCulture) & "," & vehType
         End Function
 
     End Structure
@@ -52,6 +52,10 @@ Public Class frmCount
 
     End Sub
     Private Sub frmCount_Keydown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+        ' Like the buttons, the keys wait until a video is open.
+        If Not cmdPause.Enabled Then
+            Exit Sub
+        End If
         Select Case e.KeyCode
             Case Keys.A
                 addStr("Auto")
@@ -146,7 +150,7 @@ Public Class frmCount
                 Next
                 ' After the loop, fields still holds the last saved line, so playback resumes at
                 ' the time of the last recorded vehicle.
-                capturez.SetCaptureProperty(CAP_PROP.CV_CAP_PROP_POS_MSEC, CDbl(fields(2)) * 1000)
+                capturez.SetCaptureProperty(CAP_PROP.CV_CAP_PROP_POS_MSEC, Val(fields(2)) * 1000)
                 img = capturez.RetrieveBgrFrame()
                 PictureBox1.Image = img.ToBitmap
                 cmdGoTo.Enabled = True
@@ -191,6 +195,12 @@ Public Class frmCount
         ' only on the timer interval.
         capturez.SetCaptureProperty(CAP_PROP.CV_CAP_PROP_POS_FRAMES, capturez.GetCaptureProperty(CAP_PROP.CV_CAP_PROP_POS_FRAMES) + 1)
         Dim img As Image(Of Bgr, Byte) = capturez.RetrieveBgrFrame()
+        ' Past the last frame there is none, and playback stops.
+        If img Is Nothing Then
+            Timer1.Enabled = False
+            cmdPause.Text = "Play"
+            Exit Sub
+        End If
         ' The frame is resized to 1280x720 to match PictureBox1, which keeps the marker loop's x
         ' range of 0 to 1279 inside the bitmap.
         Dim img1 As Image(Of Bgr, Byte) = img.Resize(1280, 720, Emgu.CV.CvEnum.INTER.CV_INTER_CUBIC)
@@ -232,10 +242,14 @@ Public Class frmCount
         ' restarts only if it was playing ("Pause" shown).
         Timer1.Enabled = False
         Dim seekTime As Integer
-        seekTime = InputBox("Enter the seek time of video in seconds", "Goto Time", 0)
-        capturez.SetCaptureProperty(CAP_PROP.CV_CAP_PROP_POS_MSEC, seekTime * 1000)
-        Dim img As Image(Of Bgr, Byte) = capturez.RetrieveBgrFrame()
-        PictureBox1.Image = img.ToBitmap
+        Try
+            seekTime = InputBox("Enter the seek time of video in seconds", "Goto Time", 0)
+            capturez.SetCaptureProperty(CAP_PROP.CV_CAP_PROP_POS_MSEC, seekTime * 1000)
+            Dim img As Image(Of Bgr, Byte) = capturez.RetrieveBgrFrame()
+            PictureBox1.Image = img.ToBitmap
+        Catch ex As Exception
+            MsgBox("Entered value greater than length of video or you did not enter an integer value")
+        End Try
         If cmdPause.Text = "Pause" Then
             Timer1.Enabled = True
         End If
@@ -251,7 +265,7 @@ Public Class frmCount
         Dim fs As System.IO.FileStream = _
         System.IO.File.Create(SaveFileDialog1.FileName)
         fs.Close()
-        Dim auto, bike, bus, car, heavy, multi As Integer
+        Dim auto, bike, bus, car, heavy, multi, lcv As Integer
         For Each T As Object In dynArray
             Dim fields() As String
             fields = Split(T.ToString, ",")
@@ -268,9 +282,11 @@ Public Class frmCount
                     bus = bus + 1
                 Case "Multi Axle"
                     multi = multi + 1
+                Case "LCV"
+                    lcv = lcv + 1
             End Select
         Next
-        System.IO.File.AppendAllText(SaveFileDialog1.FileName, "Auto, Bike, Car, Bus, Heavy, Multi Axle" & vbCrLf & auto & "," & bike & "," & car & "," & bus & "," & heavy & "," & multi)
+        System.IO.File.AppendAllText(SaveFileDialog1.FileName, "Auto, Bike, Car, Bus, Heavy, Multi Axle, LCV" & vbCrLf & auto & "," & bike & "," & car & "," & bus & "," & heavy & "," & multi & "," & lcv)
         Diagnostics.Process.Start("xdg-open", SaveFileDialog1.FileName)
     End Sub
     Private Sub cmdPause_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdPause.GotFocus

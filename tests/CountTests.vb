@@ -9,9 +9,9 @@ Public Class CountTests
              End Sub)
     End Sub
 
-    Private Shared Sub SeekTo(ByVal count As frmCount, ByVal seconds As String)
-        Answering({seconds}, Sub() PressKey(count, Keys.G))
-    End Sub
+    Private Shared Function SeekTo(ByVal count As frmCount, ByVal seconds As String) As List(Of String)
+        Return Answering({seconds}, Sub() PressKey(count, Keys.G))
+    End Function
 
     ''' <summary>J2: the first frame, frame number, time and total frames are shown.</summary>
     <Fact>
@@ -33,9 +33,16 @@ Public Class CountTests
                            End Sub)
     End Sub
 
-    ''' <summary>J3: play and pause, slow, fast down to its floor, go to a time.</summary>
+    ''' <summary>J3: no key works before a video; play and pause, slow, fast down to its floor, go to a time or refuse it.</summary>
     <Fact>
     Public Sub PlaybackControls()
+        OnUi(Sub()
+                 Dim count As frmCount = Forms.frmCount
+                 WithForm(count, Sub()
+                                     Assert.Empty(PressKeys(count, Keys.Space, Keys.G, Keys.A))
+                                     Assert.Equal({"Play", ""}, {count.cmdPause.Text, count.txtVehNo.Text})
+                                 End Sub)
+             End Sub)
         Counting(NewVideo(), Sub(count, opened)
                                  PressKey(count, Keys.S, 4)
                                  Assert.Equal(256, count.Timer1.Interval)
@@ -54,7 +61,18 @@ Public Class CountTests
 
                                  SeekTo(count, "2")
                                  Assert.Equal({"50", "2"}, {count.txtFrameNo.Text, count.txtTime.Text})
+                                 For Each refused As String In {"", "two", "9"}
+                                     Assert.Equal({"Entered value greater than length of video or you did not enter an integer value"}, SeekTo(count, refused))
+                                 Next
                              End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PlaybackStopsAtTheLastFrame()
+        Counting(NewVideo(1), Sub(count, opened)
+                                  Assert.Empty(PlayToTheEnd(count.Timer1, count.cmdPause))
+                                  Assert.Equal({"Play", "25"}, {count.cmdPause.Text, count.txtFrameNo.Text})
+                              End Sub)
     End Sub
 
     ''' <summary>J4: a click draws the reference line, and it stays on the frames that follow.</summary>
@@ -87,33 +105,36 @@ Public Class CountTests
         Assert.Equal("1,1,0.04,Auto" & vbCrLf & "2,50,2,Car" & vbCrLf & "3,50,2,LCV" & vbCrLf, SessionFile(video, "cfk"))
     End Sub
 
-    ''' <summary>J6: the summary CSV counts each class in the code's six columns.</summary>
+    ''' <summary>J6: the summary CSV counts each class in its column, on a system with a decimal comma too.</summary>
     <Fact>
     Public Sub ExportSummaryCountsEachClass()
         Dim video As String = NewVideo()
-        Counting(video, Sub(count, opened)
-                            For Each key As Keys In {Keys.A, Keys.A, Keys.B, Keys.C, Keys.U, Keys.H, Keys.M, Keys.L}
-                                PressKey(count, key)
-                            Next
-                            ChooseFile(count.SaveFileDialog1, IO.Path.ChangeExtension(video, "csv"))
-                        End Sub)
-        Assert.Equal("Auto, Bike, Car, Bus, Heavy, Multi Axle" & vbCrLf & "2,1,1,1,1,1", SessionFile(video, "csv"))
+        InCulture("de-DE", Sub() Counting(video, Sub(count, opened)
+                                                     For Each key As Keys In {Keys.A, Keys.A, Keys.B, Keys.C, Keys.U, Keys.H, Keys.M, Keys.L}
+                                                         PressKey(count, key)
+                                                     Next
+                                                     ChooseFile(count.SaveFileDialog1, IO.Path.ChangeExtension(video, "csv"))
+                                                 End Sub))
+        Assert.Equal("Auto, Bike, Car, Bus, Heavy, Multi Axle, LCV" & vbCrLf & "2,1,1,1,1,1,1", SessionFile(video, "csv"))
     End Sub
 
-    ''' <summary>J7: opening the video again reloads the rows, the numbering and the position.</summary>
+    ''' <summary>J7: opening the video again reloads the rows, the numbering and the position, on a system with a decimal comma too.</summary>
     <Fact>
     Public Sub ReopeningResumesTheSession()
         Dim video As String = NewVideo()
-        Counting(video, Sub(count, opened)
-                            PressKey(count, Keys.A)
-                            SeekTo(count, "2")
-                            PressKey(count, Keys.B)
-                        End Sub)
-        Counting(video, Sub(count, opened)
-                            Assert.Equal({"Previous data loaded successfully. Continue counting"}, opened)
-                            Assert.Equal({"3", "50"}, {count.txtVehNo.Text, count.txtFrameNo.Text})
-                            PressKey(count, Keys.C)
-                        End Sub)
+        InCulture("de-DE", Sub()
+                               Counting(video, Sub(count, opened) PressKey(count, Keys.A))
+                               Counting(video, Sub(count, opened)
+                                                   Assert.Equal({"Previous data loaded successfully. Continue counting"}, opened)
+                                                   Assert.Equal({"2", "1"}, {count.txtVehNo.Text, count.txtFrameNo.Text})
+                                                   SeekTo(count, "2")
+                                                   PressKey(count, Keys.B)
+                                               End Sub)
+                               Counting(video, Sub(count, opened)
+                                                   Assert.Equal({"3", "50"}, {count.txtVehNo.Text, count.txtFrameNo.Text})
+                                                   PressKey(count, Keys.C)
+                                               End Sub)
+                           End Sub)
         Assert.Equal("1,1,0.04,Auto" & vbCrLf & "2,50,2,Bike" & vbCrLf & "3,50,2,Car" & vbCrLf, SessionFile(video, "cfk"))
     End Sub
 

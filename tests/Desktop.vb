@@ -113,6 +113,16 @@ Friend Module Desktop
         Next
     End Sub
 
+    ''' <summary>Presses the keys, lets the form run a moment and returns the messages shown.</summary>
+    Function PressKeys(ByVal form As Form, ByVal ParamArray keys As Keys()) As List(Of String)
+        Return Answering(Sub()
+                             For Each key As Keys In keys
+                                 PressKey(form, key)
+                             Next
+                             Pump(100)
+                         End Sub)
+    End Function
+
     ''' <summary>Four calibration corners, as the forms store them, that fit a camera for "20,10".</summary>
     ReadOnly Corners As Point() = {New Point(573, 365), New Point(289, 417), New Point(784, 494), New Point(448, 586)}
 
@@ -148,6 +158,32 @@ Friend Module Desktop
             Thread.Sleep(5)
         End While
     End Sub
+
+    ''' <summary>Runs body with the forms' thread in the named culture, as on a system set to it.</summary>
+    Sub InCulture(ByVal name As String, ByVal body As Action)
+        Dim usual As Globalization.CultureInfo = Nothing
+        OnUi(Sub()
+                 usual = Thread.CurrentThread.CurrentCulture
+                 Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(name)
+             End Sub)
+        Try
+            body()
+        Finally
+            OnUi(Sub() Thread.CurrentThread.CurrentCulture = usual)
+        End Try
+    End Sub
+
+    ''' <summary>Presses Play and lets the video run until the timer stops, for 20 seconds at most: returns the messages shown.</summary>
+    Function PlayToTheEnd(ByVal timer As Windows.Forms.Timer, ByVal play As Button) As List(Of String)
+        timer.Interval = 32
+        play.PerformClick()
+        Dim stopAt As Date = Date.Now.AddSeconds(20)
+        Return Answering(Sub()
+                             While timer.Enabled AndAlso Date.Now < stopAt
+                                 Pump(50)
+                             End While
+                         End Sub)
+    End Function
 
     ''' <summary>A new folder holding road.mp4: a 320x240 test pattern, 25 frames per second.</summary>
     Function NewVideo(Optional ByVal seconds As Integer = 4) As String
