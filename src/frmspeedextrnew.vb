@@ -38,7 +38,7 @@ Public Class frmspeedextrnew
         Public Overrides Function ToString() As String
             ' Field order must match the calibration-file loader in OpenFileDialog1_FileOk:
             ' vehicle, frame, time, type, x, y.
-            Return CStr(vehNo) & "," & CStr(frameNum) & "," & CStr(vidTime) & "," & vehType & "," & CStr(x) & "," & CStr(y)
+            Return CStr(vehNo) & "," & CStr(frameNum) & "," & vidTime.ToString(Globalization.CultureInfo.InvariantCulture) & "," & vehType & "," & CStr(x) & "," & CStr(y)
         End Function
 
         Function realvalues() As String
@@ -57,13 +57,13 @@ Public Class frmspeedextrnew
         Public Overrides Function ToString() As String
             ' Field order must match the speed-file loader: vehicle, frame, entry time, exit time,
             ' type. Speed is not stored; it is worked out on export.
-            Return CStr(vehNo) & "," & CStr(frameNum) & "," & CStr(vidTime1) & "," & CStr(vidTime2) & "," & vehType
+            Return CStr(vehNo) & "," & CStr(frameNum) & "," & vidTime1.ToString(Globalization.CultureInfo.InvariantCulture) & "," & vidTime2.ToString(Globalization.CultureInfo.InvariantCulture) & "," & vehType
         End Function
 
         Function speeddata() As String
             ' Reaches length through the form's default instance. Speed is length over transit
             ' time, e.g. 20 over 13.6 - 12.0 s gives 12.5 per second. Equal times give Infinity.
-            Return CStr(vehNo) & "," & CStr(frameNum) & "," & CStr(vidTime1) & "," & CStr(vidTime2) & "," & vehType & "," & CStr(frmspeedextrnew.length / (vidTime2 - vidTime1))
+            Return CStr(vehNo) & "," & CStr(frameNum) & "," & vidTime1.ToString(Globalization.CultureInfo.InvariantCulture) & "," & vidTime2.ToString(Globalization.CultureInfo.InvariantCulture) & "," & vehType & "," & (frmspeedextrnew.length / (vidTime2 - vidTime1)).ToString(Globalization.CultureInfo.InvariantCulture)
         End Function
 
 
@@ -133,6 +133,10 @@ Public Class frmspeedextrnew
     End Sub
 
     Private Sub frmSpeedExtrNew_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+        ' The keys wait until a video is open.
+        If capturez Is Nothing Then
+            Exit Sub
+        End If
         Select Case e.KeyCode
 
             Case Keys.A
@@ -140,7 +144,7 @@ Public Class frmspeedextrnew
                 ' The second records the vehicle under the second key's class and clears time1. An
                 ' entry marked at exactly 0 s therefore counts as no entry.
                 If time1 = 0 Then
-                    time1 = Val(txtTime.Text)
+                    time1 = CDbl(txtTime.Text)
                 Else
                     addStr("Auto")
                     time1 = 0
@@ -149,7 +153,7 @@ Public Class frmspeedextrnew
 
             Case Keys.B
                 If time1 = 0 Then
-                    time1 = Val(txtTime.Text)
+                    time1 = CDbl(txtTime.Text)
                 Else
                     addStr("Bike")
                     time1 = 0
@@ -158,7 +162,7 @@ Public Class frmspeedextrnew
 
             Case Keys.C 'Car
                 If time1 = 0 Then
-                    time1 = Val(txtTime.Text)
+                    time1 = CDbl(txtTime.Text)
                 Else
                     addStr("Car")
                     time1 = 0
@@ -166,7 +170,7 @@ Public Class frmspeedextrnew
 
             Case Keys.H 'Heavy
                 If time1 = 0 Then
-                    time1 = Val(txtTime.Text)
+                    time1 = CDbl(txtTime.Text)
                 Else
                     addStr("Heavy")
                     time1 = 0
@@ -174,7 +178,7 @@ Public Class frmspeedextrnew
 
             Case Keys.U 'Bus
                 If time1 = 0 Then
-                    time1 = Val(txtTime.Text)
+                    time1 = CDbl(txtTime.Text)
                 Else
                     addStr("Bus")
                     time1 = 0
@@ -182,7 +186,7 @@ Public Class frmspeedextrnew
 
             Case Keys.M 'Multi Axle
                 If time1 = 0 Then
-                    time1 = Val(txtTime.Text)
+                    time1 = CDbl(txtTime.Text)
                 Else
                     addStr("Multi Axle")
                     time1 = 0
@@ -190,7 +194,7 @@ Public Class frmspeedextrnew
 
             Case Keys.L 'LCV
                 If time1 = 0 Then
-                    time1 = Val(txtTime.Text)
+                    time1 = CDbl(txtTime.Text)
                 Else
                     addStr("LCV")
                     time1 = 0
@@ -354,6 +358,10 @@ Public Class frmspeedextrnew
     End Sub
 
     Private Sub cmdPause_Click(sender As Object, e As EventArgs) Handles cmdPause.Click
+        ' There is nothing to play until a video is open.
+        If capturez Is Nothing Then
+            Exit Sub
+        End If
         If Not Timer1.Enabled Then
             Timer1.Enabled = True
             cmdPause.Text = "Pause"
@@ -464,6 +472,12 @@ Public Class frmspeedextrnew
             capturez.SetCaptureProperty(CAP_PROP.CV_CAP_PROP_POS_FRAMES, capturez.GetCaptureProperty(CAP_PROP.CV_CAP_PROP_POS_FRAMES))
         End If
         Dim image2 As Emgu.CV.Image(Of Bgr, Byte) = capturez.RetrieveBgrFrame
+        ' A playback step past the last frame finds none, and playback stops.
+        If image2 Is Nothing And a = 1 Then
+            Timer1.Enabled = False
+            cmdPause.Text = "Play"
+            Exit Sub
+        End If
         ' Frames are scaled to 1280x720, the picture box size, so drawn marks and stored
         ' coordinates share one pixel space.
         Dim fnlimage As Emgu.CV.Image(Of Bgr, Byte) = image2.Resize(1280, 720, INTER.CV_INTER_CUBIC)
@@ -557,6 +571,8 @@ Public Class frmspeedextrnew
             g.DrawLine(p, X(2), Y(2), X(3), Y(3))
             g.DrawLine(p, X(1), Y(1), X(3), Y(3))
         End If
+        p.Dispose()
+        g.Dispose()
 
         ' The bitmap is drawn on in place, so callers that ignore the return value still get the
         ' outline.

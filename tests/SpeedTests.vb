@@ -53,9 +53,18 @@ Public Class SpeedTests
                                End Sub)
     End Sub
 
-    ''' <summary>J10: play and pause, slow, fast down to its floor, go to a time.</summary>
+    ''' <summary>J10: nothing plays before a video; play and pause, slow, fast down to its floor, go to a time.</summary>
     <Fact>
     Public Sub PlaybackControls()
+        OnUi(Sub()
+                 Dim speed As frmspeedextrnew = Forms.frmspeedextrnew
+                 WithForm(speed, Sub()
+                                     Assert.Empty(PressKeys(speed, Keys.A, Keys.Space))
+                                     speed.cmdPause.PerformClick()
+                                     Pump(100)
+                                     Assert.Equal("Play", speed.cmdPause.Text)
+                                 End Sub)
+             End Sub)
         Extracting(NewVideo(), Sub(speed, opened)
                                    PressKey(speed, Keys.S, 4)
                                    PressKey(speed, Keys.Space)
@@ -68,6 +77,14 @@ Public Class SpeedTests
                                    Assert.Empty(SeekTo(speed, "2"))
                                    Assert.Equal({"50", "2"}, {speed.txtFrameNo.Text, speed.txtTime.Text})
                                End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PlaybackStopsAtTheLastFrame()
+        Extracting(NewVideo(1), Sub(speed, opened)
+                                    Assert.Empty(PlayToTheEnd(speed.Timer1, speed.cmdPause))
+                                    Assert.Equal("Play", speed.cmdPause.Text)
+                                End Sub)
     End Sub
 
     <Fact>
@@ -90,22 +107,22 @@ Public Class SpeedTests
         Assert.Equal("1,50,0.04,2,Bike" & vbCrLf, SessionFile(video, "cfl"))
     End Sub
 
-    ''' <summary>J12: the CSV's speed is length over the time between entry and exit.</summary>
+    ''' <summary>J12: the CSV's speed is length over the time between entry and exit, on a system with a decimal comma too.</summary>
     <Fact>
     Public Sub ExportDataGivesSpeeds()
         Dim video As String = NewVideo()
-        Extracting(video, Sub(speed, opened)
-                              OneVehicle(speed)
-                              ChooseFile(speed.SaveFileDialog1, IO.Path.ChangeExtension(video, "csv"))
-                          End Sub)
+        InCulture("de-DE", Sub() Extracting(video, Sub(speed, opened)
+                                                       OneVehicle(speed)
+                                                       ChooseFile(speed.SaveFileDialog1, IO.Path.ChangeExtension(video, "csv"))
+                                                   End Sub))
         Assert.Equal("Veh No, Frame No, Start Time(s), End Time(s), Veh Type, Speed(m/s)" & vbCrLf & "1,50,0.04,2,Bike," & CStr(20 / 1.96) & vbCrLf, SessionFile(video, "csv"))
     End Sub
 
-    ''' <summary>J13: closing keeps the calibration and vehicles; opening again reloads both.</summary>
+    ''' <summary>J13: closing keeps the calibration and vehicles, in the same form on a system with a decimal comma; opening again reloads both.</summary>
     <Fact>
     Public Sub ReopeningResumesTheSession()
         Dim video As String = NewVideo()
-        Extracting(video, Sub(speed, opened) OneVehicle(speed))
+        InCulture("de-DE", Sub() Extracting(video, Sub(speed, opened) OneVehicle(speed)))
         Assert.Equal(CornerRows & "0" & vbCrLf & "20" & vbCrLf & "10" & vbCrLf, SessionFile(video, "cfg"))
         Extracting(video, Sub(speed, opened)
                               Assert.Equal({"Video calibration completed using earlier calibration pattern. Continue the speed extraction"}, opened)
