@@ -20,10 +20,10 @@ Public Class frmTrajExtr
             ' This comma order is both the cfg row format and the layout that is parsed back by
             ' index: field 1 is the frame, and fields 4 and 5 are x and y. Changing it breaks
             ' loading, markers and calibration.
-            Return vehNo & "," & frameNum & "," & vidTime & "," & vehType & "," & x & "," & y
+            Return vehNo & "," & frameNum & "," & vidTime.ToString(Globalization.CultureInfo.InvariantCulture) & "," & vehType & "," & x & "," & y
         End Function
         Public Function realvalues() As String
-            Return vehNo & "," & frameNum & "," & vidTime & "," & vehType & "," & frmTrajExtr.realX(x, y) & "," & frmTrajExtr.realY(x, y)
+            Return vehNo & "," & frameNum & "," & vidTime.ToString(Globalization.CultureInfo.InvariantCulture) & "," & vehType & "," & frmTrajExtr.realX(x, y).ToString(Globalization.CultureInfo.InvariantCulture) & "," & frmTrajExtr.realY(x, y).ToString(Globalization.CultureInfo.InvariantCulture)
         End Function
     End Structure
     ''' <summary>
@@ -96,15 +96,15 @@ Public Class frmTrajExtr
             Case Keys.H
                 lstVehType.Text = "Heavy"
             Case Keys.D
-                cmdDel_Click(sender, e)
+                If cmdDel.Enabled Then cmdDel_Click(sender, e)
             Case Keys.N
-                cmdNext_Click(sender, e)
+                If cmdNext.Enabled Then cmdNext_Click(sender, e)
             Case Keys.P
-                cmdPrev_Click(sender, e)
+                If cmdPrev.Enabled Then cmdPrev_Click(sender, e)
             Case Keys.S
-                cmdSave_Click(sender, e)
+                If cmdSave.Enabled Then cmdSave_Click(sender, e)
             Case Keys.G
-                cmdGoTo_Click(sender, e)
+                If cmdGoTo.Enabled Then cmdGoTo_Click(sender, e)
             Case Keys.L
                 lstVehType.Text = "LCV"
             Case Keys.M
@@ -533,12 +533,20 @@ Public Class frmTrajExtr
             myGraphics.DrawLine(myPen, X(2), Y(2), X(3), Y(3))
             myGraphics.DrawLine(myPen, X(1), Y(1), X(3), Y(3))
         End If
+        myPen.Dispose()
+        myGraphics.Dispose()
 
         Return pic
     End Function
 
     Private Sub cmdGoTo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdGoTo.Click
-        Dim time As Double = InputBox("Enter the seek time of video in Seconds", "Time")
+        Dim time As Double
+        Try
+            time = InputBox("Enter the seek time of video in Seconds", "Time")
+        Catch ex As Exception
+            MsgBox("You did not enter a valid number", MsgBoxStyle.Critical, "Error")
+            Exit Sub
+        End Try
         If time * capturez.GetCaptureProperty(Emgu.CV.CvEnum.CAP_PROP.CV_CAP_PROP_FPS) > capturez.GetCaptureProperty(Emgu.CV.CvEnum.CAP_PROP.CV_CAP_PROP_FRAME_COUNT) Then
             MsgBox("Entered value greater than the length of video", MsgBoxStyle.OkOnly, "Error")
             Exit Sub
@@ -556,7 +564,7 @@ Public Class frmTrajExtr
 
         Dim exportFile As IO.FileStream
         If dynArray.Count > 3 Then
-            SaveFileDialog1.ShowDialog()
+            If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
 
             ' The cfg file restores only the points, not the angles, so camPar must run on the
             ' first four rows before realvalues is used.
@@ -568,7 +576,8 @@ Public Class frmTrajExtr
                 exportFile.Close()
                 Dim data As New System.Text.StringBuilder
                 Dim s As Object
-                For Each s In dynArray
+                ' The first four entries are the calibration corners, not vehicles.
+                For Each s In dynArray.GetRange(4, dynArray.Count - 4)
 
                     data.Append(s.realvalues & vbCrLf)
 

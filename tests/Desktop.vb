@@ -131,12 +131,14 @@ Friend Module Desktop
 
     ''' <summary>Clicks the four corners, answers "L,B" and returns the messages shown.</summary>
     Function Calibrate(ByVal picture As PictureBox, ByVal lengthBreadth As String) As List(Of String)
-        Return Answering({lengthBreadth}, Sub()
-                                              For Each corner As Point In Corners
-                                                  ClickAt(picture, corner.X, corner.Y)
-                                              Next
-                                          End Sub)
+        Return Answering({lengthBreadth}, Sub() ClickCorners(picture))
     End Function
+
+    Sub ClickCorners(ByVal picture As PictureBox)
+        For Each corner As Point In Corners
+            ClickAt(picture, corner.X, corner.Y)
+        Next
+    End Sub
 
     ''' <summary>Clicks the picture at (x, y) of its own area, wherever its window is.</summary>
     Sub ClickAt(ByVal picture As PictureBox, ByVal x As Integer, ByVal y As Integer)

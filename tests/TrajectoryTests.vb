@@ -42,31 +42,36 @@ Public Class TrajectoryTests
                                       End Sub)
     End Sub
 
-    ''' <summary>J16: a class and a click store the vehicle and step on; Delete, Previous, Next, Save.</summary>
+    ''' <summary>J16: a class and a click store the vehicle and step on; each key works only while its button does: Delete, Previous, Next, Go To, Save.</summary>
     <Fact>
     Public Sub TrackingVehicles()
         Dim video As String = NewVideo()
         Calibrated(video, Sub(traj)
                               Assert.Equal({"Enter Vehicle Type"}, Answering(Sub() ClickAt(traj.PictureBox1, 600, 400)))
+                              PressKey(traj, Keys.S)
+                              Assert.Equal("1", traj.txtVehNo.Text)
                               PressKey(traj, Keys.C)
                               ClickAt(traj.PictureBox1, 600, 400)
-                              ClickAt(traj.PictureBox1, 620, 410)
-                              Assert.Equal("10", traj.txtFrameNo.Text)
+                              ClickAt(traj.PictureBox1, 1, 2)
                               PressKey(traj, Keys.P)
-                              Assert.Equal("5", traj.txtFrameNo.Text)
-                              Assert.True(IsMarked(traj.PictureBox1, 620, 410))
-                              Assert.False(IsMarked(traj.PictureBox1, 600, 400))
                               PressKey(traj, Keys.N)
+                              Assert.Empty(Answering(Sub() PressKey(traj, Keys.G)))
+                              Assert.Equal("10", traj.txtFrameNo.Text)
                               ClickAt(traj.PictureBox1, 640, 420)
                               PressKey(traj, Keys.D)
                               Assert.Equal("10", traj.txtFrameNo.Text)
                               PressKey(traj, Keys.S)
-                              Assert.Equal("2", traj.txtVehNo.Text)
+                              PressKey(traj, Keys.D)
+                              Assert.Equal({"2", "10"}, {traj.txtVehNo.Text, traj.txtFrameNo.Text})
+                              PressKey(traj, Keys.P)
+                              Assert.Equal("5", traj.txtFrameNo.Text)
+                              Assert.True(IsMarked(traj.PictureBox1, 0, 0))
+                              Assert.False(IsMarked(traj.PictureBox1, 600, 400))
                           End Sub)
-        Assert.Equal(CornerRows & "1,0,0,Car,600,400" & vbCrLf & "1,5,0.2,Car,620,410" & vbCrLf & "5" & vbCrLf & "20" & vbCrLf & "10" & vbCrLf, SessionFile(video, "cfg"))
+        Assert.Equal(CornerRows & "1,0,0,Car,600,400" & vbCrLf & "1,5,0.2,Car,1,2" & vbCrLf & "5" & vbCrLf & "20" & vbCrLf & "10" & vbCrLf, SessionFile(video, "cfg"))
     End Sub
 
-    ''' <summary>J17: Go To seeks to a time and refuses one past the end of the video.</summary>
+    ''' <summary>J17: Go To seeks to a time and refuses one past the end of the video or no number.</summary>
     <Fact>
     Public Sub GoToTime()
         Calibrated(NewVideo(), Sub(traj)
@@ -74,26 +79,28 @@ Public Class TrajectoryTests
                                    Assert.Equal({"50", "2"}, {traj.txtFrameNo.Text, traj.txtTime.Text})
                                    Assert.Equal({"Entered value greater than the length of video"}, Answering({"10"}, Sub() PressKey(traj, Keys.G)))
                                    Assert.Equal("50", traj.txtFrameNo.Text)
+                                   For Each refused As String In {"", "two"}
+                                       Assert.Equal({"You did not enter a valid number"}, Answering({refused}, Sub() PressKey(traj, Keys.G)))
+                                   Next
                                End Sub)
     End Sub
 
-    ''' <summary>J18: every click is exported with its real-world X and Y from the fitted camera.</summary>
+    ''' <summary>J18: every vehicle click is exported with its real-world X and Y from the fitted camera, on a system with a decimal comma too.</summary>
     <Fact>
     Public Sub ExportDataGivesRealWorldCoordinates()
         Dim video As String = NewVideo()
         Dim csv As String = IO.Path.ChangeExtension(video, "csv")
-        Calibrated(video, Sub(traj)
-                              PressKey(traj, Keys.B)
-                              ClickAt(traj.PictureBox1, 1000, 100)
-                              Assert.Equal({Fitted}, Answering({csv}, Sub() traj.cmdExport.PerformClick()))
-                          End Sub)
+        InCulture("de-DE", Sub() Tracking(video, {"0,2"}, Sub(traj, opened)
+                                                              Calibrate(traj.PictureBox1, "20,10")
+                                                              PressKey(traj, Keys.B)
+                                                              ClickCorners(traj.PictureBox1)
+                                                              Assert.Equal({Fitted}, Answering({csv}, Sub() traj.cmdExport.PerformClick()))
+                                                          End Sub))
         Dim rows As String() = SessionFile(video, "csv").Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
         Assert.Equal("Vehicle No., Frame No, Time (s), Vehicle Type,  X (m), Y (m)", rows(0))
-        Assert.Equal(6, rows.Length)
-        Assert.All(rows.Skip(1).Take(4), Sub(row) Assert.StartsWith("1,1,0.04,,", row))
-        Assert.StartsWith("1,0,0,Bike,", rows(5))
-        ' The fitted camera gives back the clicked rectangle: sides L and B, and its diagonal.
-        Dim corner As Double()() = rows.Skip(1).Take(4).Select(Function(row) row.Split(","c).Skip(4).Select(AddressOf Double.Parse).ToArray()).ToArray()
+        Assert.Equal({"1,0,0,Bike", "1,5,0.2,Bike", "1,10,0.4,Bike", "1,15,0.6,Bike"}, rows.Skip(1).Select(Function(row) String.Join(",", row.Split(","c).Take(4))))
+        ' A vehicle clicked on the rectangle's corners is placed on it: sides L and B, and its diagonal.
+        Dim corner As Double()() = rows.Skip(1).Select(Function(row) row.Split(","c).Skip(4).Select(AddressOf Double.Parse).ToArray()).ToArray()
         Dim apart As Func(Of Integer, Integer, Double) = Function(a, b) Math.Sqrt((corner(a)(0) - corner(b)(0)) ^ 2 + (corner(a)(1) - corner(b)(1)) ^ 2)
         Assert.Equal({20.0, 10.0, 10.0, 20.0, 22.361}, {apart(0, 1), apart(0, 2), apart(1, 3), apart(2, 3), apart(0, 3)}.Select(Function(d) Math.Round(d, 3)))
     End Sub
