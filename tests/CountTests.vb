@@ -9,10 +9,6 @@ Public Class CountTests
              End Sub)
     End Sub
 
-    Private Shared Function SeekTo(ByVal count As frmCount, ByVal seconds As String) As List(Of String)
-        Return Answering({seconds}, Sub() PressKey(count, Keys.G))
-    End Function
-
     ''' <summary>J2: the first frame, frame number, time and total frames are shown.</summary>
     <Fact>
     Public Sub OpeningAVideoShowsItsFirstFrame()

@@ -113,6 +113,11 @@ Friend Module Desktop
         Next
     End Sub
 
+    ''' <summary>Presses G and answers the Go To prompt with seconds: returns the messages shown.</summary>
+    Function SeekTo(ByVal form As Form, ByVal seconds As String) As List(Of String)
+        Return Answering({seconds}, Sub() PressKey(form, Keys.G))
+    End Function
+
     ''' <summary>Presses the keys, lets the form run a moment and returns the messages shown.</summary>
     Function PressKeys(ByVal form As Form, ByVal ParamArray keys As Keys()) As List(Of String)
         Return Answering(Sub()

@@ -12,10 +12,6 @@ Public Class SpeedTests
              End Sub)
     End Sub
 
-    Private Shared Function SeekTo(ByVal speed As frmspeedextrnew, ByVal seconds As String) As List(Of String)
-        Return Answering({seconds}, Sub() PressKey(speed, Keys.G))
-    End Function
-
     ''' <summary>Calibrates, then vehicle 1 enters as an Auto at 0.04 s and leaves as a Bike at 2 s.</summary>
     Private Shared Sub OneVehicle(ByVal speed As frmspeedextrnew)
         Calibrate(speed.PictureBox1, "20,10")

@@ -75,12 +75,12 @@ Public Class TrajectoryTests
     <Fact>
     Public Sub GoToTime()
         Calibrated(NewVideo(), Sub(traj)
-                                   Assert.Empty(Answering({"2"}, Sub() PressKey(traj, Keys.G)))
+                                   Assert.Empty(SeekTo(traj, "2"))
                                    Assert.Equal({"50", "2"}, {traj.txtFrameNo.Text, traj.txtTime.Text})
-                                   Assert.Equal({"Entered value greater than the length of video"}, Answering({"10"}, Sub() PressKey(traj, Keys.G)))
+                                   Assert.Equal({"Entered value greater than the length of video"}, SeekTo(traj, "10"))
                                    Assert.Equal("50", traj.txtFrameNo.Text)
                                    For Each refused As String In {"", "two"}
-                                       Assert.Equal({"You did not enter a valid number"}, Answering({refused}, Sub() PressKey(traj, Keys.G)))
+                                       Assert.Equal({"You did not enter a valid number"}, SeekTo(traj, refused))
                                    Next
                                End Sub)
     End Sub
