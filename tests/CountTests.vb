@@ -9,7 +9,7 @@ Public Class CountTests
              End Sub)
     End Sub
 
-    ''' <summary>J2: the first frame, frame number, time and total frames are shown.</summary>
+    ''' <summary>The first frame, frame number, time and total frames are shown.</summary>
     <Fact>
     Public Sub OpeningAVideoShowsItsFirstFrame()
         Counting(NewVideo(), Sub(count, opened)
@@ -29,7 +29,7 @@ Public Class CountTests
                            End Sub)
     End Sub
 
-    ''' <summary>J3: no key works before a video; play and pause, slow, fast down to its floor, go to a time or refuse it.</summary>
+    ''' <summary>No key works before a video; play and pause, slow, fast down to its floor, go to a time or refuse it.</summary>
     <Fact>
     Public Sub PlaybackControls()
         OnUi(Sub()
@@ -71,7 +71,7 @@ Public Class CountTests
                               End Sub)
     End Sub
 
-    ''' <summary>J4: a click draws the reference line, and it stays on the frames that follow.</summary>
+    ''' <summary>A click draws the reference line, and it stays on the frames that follow.</summary>
     <Fact>
     Public Sub ClickDrawsTheReferenceLine()
         Counting(NewVideo(), Sub(count, opened)
@@ -87,7 +87,7 @@ Public Class CountTests
                              End Sub)
     End Sub
 
-    ''' <summary>J5: each class key records number, frame, time and class, kept in the .cfk on close.</summary>
+    ''' <summary>Each class key records number, frame, time and class, kept in the .cfk on close.</summary>
     <Fact>
     Public Sub ClassKeysCountVehicles()
         Dim video As String = NewVideo()
@@ -101,7 +101,7 @@ Public Class CountTests
         Assert.Equal("1,1,0.04,Auto" & vbCrLf & "2,50,2,Car" & vbCrLf & "3,50,2,LCV" & vbCrLf, SessionFile(video, "cfk"))
     End Sub
 
-    ''' <summary>J6: the summary CSV counts each class in its column, on a system with a decimal comma too.</summary>
+    ''' <summary>The summary CSV counts each class in its column, on a system with a decimal comma too.</summary>
     <Fact>
     Public Sub ExportSummaryCountsEachClass()
         Dim video As String = NewVideo()
@@ -114,7 +114,7 @@ Public Class CountTests
         Assert.Equal("Auto, Bike, Car, Bus, Heavy, Multi Axle, LCV" & vbCrLf & "2,1,1,1,1,1,1", SessionFile(video, "csv"))
     End Sub
 
-    ''' <summary>J7: opening the video again reloads the rows, the numbering and the position, on a system with a decimal comma too.</summary>
+    ''' <summary>Opening the video again reloads the rows, the numbering and the position, on a system with a decimal comma too.</summary>
     <Fact>
     Public Sub ReopeningResumesTheSession()
         Dim video As String = NewVideo()

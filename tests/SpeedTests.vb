@@ -20,7 +20,7 @@ Public Class SpeedTests
         PressKey(speed, Keys.B)
     End Sub
 
-    ''' <summary>J8: a video with no calibration yet asks for the 4 points.</summary>
+    ''' <summary>A video with no calibration yet asks for the 4 points.</summary>
     <Fact>
     Public Sub OpeningAsksForCalibration()
         Extracting(NewVideo(), Sub(speed, opened)
@@ -31,7 +31,7 @@ Public Class SpeedTests
                                End Sub)
     End Sub
 
-    ''' <summary>J9: four clicks and "L,B" give camera parameters; clicking then stops.</summary>
+    ''' <summary>Four clicks and "L,B" give camera parameters; clicking then stops.</summary>
     <Fact>
     Public Sub CalibratingFitsACamera()
         Extracting(NewVideo(), Sub(speed, opened)
@@ -49,7 +49,7 @@ Public Class SpeedTests
                                End Sub)
     End Sub
 
-    ''' <summary>J10: nothing plays before a video; play and pause, slow, fast down to its floor, go to a time.</summary>
+    ''' <summary>Nothing plays before a video; play and pause, slow, fast down to its floor, go to a time.</summary>
     <Fact>
     Public Sub PlaybackControls()
         OnUi(Sub()
@@ -92,7 +92,7 @@ Public Class SpeedTests
                                End Sub)
     End Sub
 
-    ''' <summary>J11: the first class key marks the entry, the second the exit and the class.</summary>
+    ''' <summary>The first class key marks the entry, the second the exit and the class.</summary>
     <Fact>
     Public Sub EntryAndExitKeysStoreAVehicle()
         Dim video As String = NewVideo()
@@ -103,7 +103,7 @@ Public Class SpeedTests
         Assert.Equal("1,50,0.04,2,Bike" & vbCrLf, SessionFile(video, "cfl"))
     End Sub
 
-    ''' <summary>J12: the CSV's speed is length over the time between entry and exit, on a system with a decimal comma too.</summary>
+    ''' <summary>The CSV's speed is length over the time between entry and exit, on a system with a decimal comma too.</summary>
     <Fact>
     Public Sub ExportDataGivesSpeeds()
         Dim video As String = NewVideo()
@@ -114,7 +114,7 @@ Public Class SpeedTests
         Assert.Equal("Veh No, Frame No, Start Time(s), End Time(s), Veh Type, Speed(m/s)" & vbCrLf & "1,50,0.04,2,Bike," & CStr(20 / 1.96) & vbCrLf, SessionFile(video, "csv"))
     End Sub
 
-    ''' <summary>J13: closing keeps the calibration and vehicles, in the same form on a system with a decimal comma; opening again reloads both.</summary>
+    ''' <summary>Closing keeps the calibration and vehicles, in the same form on a system with a decimal comma; opening again reloads both.</summary>
     <Fact>
     Public Sub ReopeningResumesTheSession()
         Dim video As String = NewVideo()

@@ -1,5 +1,5 @@
 Public Class StartTests
-    ''' <summary>J1: the program's own start shows frmMain; each button swaps it for its tool and back.</summary>
+    ''' <summary>The program's own start shows frmMain; each button swaps it for its tool and back.</summary>
     <Fact>
     Public Sub StartWindowOpensEachToolAndComesBack()
         Dim seen As New List(Of String)

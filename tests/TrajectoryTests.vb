@@ -22,7 +22,7 @@ Public Class TrajectoryTests
                                  End Sub)
     End Sub
 
-    ''' <summary>J14: the accuracy asked on opening becomes the frame step.</summary>
+    ''' <summary>The accuracy asked on opening becomes the frame step.</summary>
     <Fact>
     Public Sub OpeningAsksTheAccuracyThenTheCalibration()
         Tracking(NewVideo(), {"0.4"}, Sub(traj, opened)
@@ -33,7 +33,7 @@ Public Class TrajectoryTests
                                       End Sub)
     End Sub
 
-    ''' <summary>J15: four clicks and "L,B" give camera parameters; points no camera fits are cleared.</summary>
+    ''' <summary>Four clicks and "L,B" give camera parameters; points no camera fits are cleared.</summary>
     <Fact>
     Public Sub CalibratingFitsACameraOrClearsThePoints()
         Tracking(NewVideo(), {"0.2"}, Sub(traj, opened)
@@ -42,7 +42,7 @@ Public Class TrajectoryTests
                                       End Sub)
     End Sub
 
-    ''' <summary>J16: a class and a click store the vehicle and step on; each key works only while its button does: Delete, Previous, Next, Go To, Save.</summary>
+    ''' <summary>A class and a click store the vehicle and step on; each key works only while its button does: Delete, Previous, Next, Go To, Save.</summary>
     <Fact>
     Public Sub TrackingVehicles()
         Dim video As String = NewVideo()
@@ -71,7 +71,7 @@ Public Class TrajectoryTests
         Assert.Equal(CornerRows & "1,0,0,Car,600,400" & vbCrLf & "1,5,0.2,Car,1,2" & vbCrLf & "5" & vbCrLf & "20" & vbCrLf & "10" & vbCrLf, SessionFile(video, "cfg"))
     End Sub
 
-    ''' <summary>J17: Go To seeks to a time and refuses one past the end of the video or no number.</summary>
+    ''' <summary>Go To seeks to a time and refuses one past the end of the video or no number.</summary>
     <Fact>
     Public Sub GoToTime()
         Calibrated(NewVideo(), Sub(traj)
@@ -85,7 +85,7 @@ Public Class TrajectoryTests
                                End Sub)
     End Sub
 
-    ''' <summary>J18: every vehicle click is exported with its real-world X and Y from the fitted camera, on a system with a decimal comma too.</summary>
+    ''' <summary>Every vehicle click is exported with its real-world X and Y from the fitted camera, on a system with a decimal comma too.</summary>
     <Fact>
     Public Sub ExportDataGivesRealWorldCoordinates()
         Dim video As String = NewVideo()
@@ -105,7 +105,7 @@ Public Class TrajectoryTests
         Assert.Equal({20.0, 10.0, 10.0, 20.0, 22.361}, {apart(0, 1), apart(0, 2), apart(1, 3), apart(2, 3), apart(0, 3)}.Select(Function(d) Math.Round(d, 3)))
     End Sub
 
-    ''' <summary>J19: closing keeps points, step, L and B; opening again restores them and clicking goes on.</summary>
+    ''' <summary>Closing keeps points, step, L and B; opening again restores them and clicking goes on.</summary>
     <Fact>
     Public Sub ReopeningResumesTheSession()
         Dim video As String = NewVideo()
