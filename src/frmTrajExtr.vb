@@ -151,7 +151,7 @@ Public Class frmTrajExtr
 
         Try
 
-            capturez = New Emgu.CV.Capture(OpenFileDialog1.FileName.ToString)
+            capturez = New Emgu.CV.Capture(OpenFileDialog1.FileName)
             ' Starts at frame 1, which the step logic in colorPctBx treats as the first frame.
             capturez.SetCaptureProperty(Emgu.CV.CvEnum.CAP_PROP.CV_CAP_PROP_POS_FRAMES, 1)
             Dim imgz As Emgu.CV.Image(Of Bgr, Byte) = capturez.RetrieveBgrFrame
@@ -180,20 +180,20 @@ Public Class frmTrajExtr
                 ' 5 and breadth at 6.
                 For lineIndex As Integer = 0 To lines.Length - 5
 
-                    Dim cOrds As String() = Split(lines(lineIndex), ",")
-                    Dim bksp As strData
+                    Dim fields As String() = Split(lines(lineIndex), ",")
+                    Dim row As strData
 
-                    bksp.vehNo = Val(cOrds(0))
-                    bksp.frameNum = Val(cOrds(1))
-                    bksp.vidTime = Val(cOrds(2))
-                    bksp.vehType = cOrds(3)
-                    bksp.x = Val(cOrds(4))
-                    bksp.y = Val(cOrds(5))
-                    dynArray.Add(bksp)
+                    row.vehNo = Val(fields(0))
+                    row.frameNum = Val(fields(1))
+                    row.vidTime = Val(fields(2))
+                    row.vehType = fields(3)
+                    row.x = Val(fields(4))
+                    row.y = Val(fields(5))
+                    dynArray.Add(row)
 
 
                     ' The next vehicle number is one past the last stored row.
-                    txtVehNo.Text = Val(cOrds(0)) + 1
+                    txtVehNo.Text = Val(fields(0)) + 1
                     vehNo = txtVehNo.Text
 
                 Next
@@ -293,9 +293,9 @@ Public Class frmTrajExtr
             Try
                 Dim lb As String = InputBox("Enter the length and width of the proposed rectangle in 'L,B' ordered pair format", "Length and Breadth")
 
-                Dim val As Array = Split(lb, ",")
-                length = val(0)
-                breadth = val(1)
+                Dim sides As Array = Split(lb, ",")
+                length = sides(0)
+                breadth = sides(1)
             Catch ex As Exception
                 MsgBox("You did not enter the values in the specified format", MsgBoxStyle.Exclamation, "Error")
             End Try
@@ -369,10 +369,10 @@ Public Class frmTrajExtr
         ' Steps back first to undo the step taken after a vehicle click.
         cmdPrev_Click(sender, e)
 
-        Dim strings As Integer
-        strings = dynArray.Count
-        If strings > 0 Then
-            dynArray.RemoveAt(strings - 1)
+        Dim count As Integer
+        count = dynArray.Count
+        If count > 0 Then
+            dynArray.RemoveAt(count - 1)
         End If
         If dynArray.Count = 0 Then
             cmdDel.Enabled = False
@@ -600,35 +600,35 @@ Public Class frmTrajExtr
     Public Sub camPar(ByVal values As ArrayList, ByVal lengthcam As Double, ByVal breadthcam As Double)
 
         Dim arrayVar As Array
-        Dim PCRz, PCRh, pcRHz, ratioNum, ratioDen As Double
-        Dim cntn As Integer = 0
+        Dim focalTanTilt, tiltLinear, tiltConstant, ratioNum, ratioDen As Double
+        Dim ptNum As Integer = 0
         For Each s In dynArray
-            If cntn = 4 Then
+            If ptNum = 4 Then
                 Exit For
             End If
             Dim sz As String = s.ToString
 
             arrayVar = Split(sz, ",")
-            ptX(cntn) = Val(arrayVar(4))
-            ptY(cntn) = Val(arrayVar(5))
+            ptX(ptNum) = Val(arrayVar(4))
+            ptY(ptNum) = Val(arrayVar(5))
 
-            cntn = cntn + 1
+            ptNum = ptNum + 1
         Next
 
         ' The swing angle must be set first, since U and V rotate the points by it.
         swngAngle = Math.Atan((beta(ptY(1), ptY(3)) * beta(ptY(2), ptY(3)) * alpha(ptX(0), ptX(2)) * chi(ptX(0), ptY(0), ptX(1), ptY(1)) - beta(ptY(0), ptY(2)) * beta(ptY(2), ptY(3)) * alpha(ptX(1), ptX(3)) * chi(ptX(0), ptY(0), ptX(1), ptY(1)) + beta(ptY(0), ptY(1)) * beta(ptY(1), ptY(3)) * alpha(ptX(2), ptX(3)) * chi(ptX(0), ptY(0), ptX(2), ptY(2)) - beta(ptY(1), ptY(3)) * beta(ptY(2), ptY(3)) * alpha(ptX(0), ptX(1)) * chi(ptX(0), ptY(0), ptX(2), ptY(2)) + beta(ptY(0), ptY(2)) * beta(ptY(2), ptY(3)) * alpha(ptX(0), ptX(1)) * chi(ptX(1), ptY(1), ptX(3), ptY(3)) - beta(ptY(0), ptY(1)) * beta(ptY(0), ptY(2)) * alpha(ptX(2), ptX(3)) * chi(ptX(1), ptY(1), ptX(3), ptY(3)) + beta(ptY(0), ptY(1)) * beta(ptY(0), ptY(2)) * alpha(ptX(1), ptX(3)) * chi(ptX(2), ptY(2), ptX(3), ptY(3)) - beta(ptY(0), ptY(1)) * beta(ptY(1), ptY(3)) * alpha(ptX(0), ptX(2)) * chi(ptX(2), ptY(2), ptX(3), ptY(3))) / (alpha(ptX(1), ptX(3)) * alpha(ptX(2), ptX(3)) * beta(ptY(0), ptY(2)) * chi(ptX(0), ptY(0), ptX(1), ptY(1)) - alpha(ptX(0), ptX(2)) * alpha(ptX(2), ptX(3)) * beta(ptY(1), ptY(3)) * chi(ptX(0), ptY(0), ptX(1), ptY(1)) + alpha(ptX(0), ptX(1)) * alpha(ptX(1), ptX(3)) * beta(ptY(2), ptY(3)) * chi(ptX(0), ptY(0), ptX(2), ptY(2)) - alpha(ptX(1), ptX(3)) * alpha(ptX(2), ptX(3)) * beta(ptY(0), ptY(1)) * chi(ptX(0), ptY(0), ptX(2), ptY(2)) + alpha(ptX(0), ptX(2)) * alpha(ptX(2), ptX(3)) * beta(ptY(0), ptY(1)) * chi(ptX(1), ptY(1), ptX(3), ptY(3)) - alpha(ptX(0), ptX(1)) * alpha(ptX(0), ptX(2)) * beta(ptY(2), ptY(3)) * chi(ptX(1), ptY(1), ptX(3), ptY(3)) + alpha(ptX(0), ptX(1)) * alpha(ptX(0), ptX(2)) * beta(ptY(1), ptY(3)) * chi(ptX(2), ptY(2), ptX(3), ptY(3)) - alpha(ptX(0), ptX(1)) * alpha(ptX(1), ptX(3)) * beta(ptY(0), ptY(2)) * chi(ptX(2), ptY(2), ptX(3), ptY(3))))
-        PCRz = -(((V(0) * U(1) - V(1) * U(0)) * (U(2) - U(3)) - (V(2) * U(3) - V(3) * U(2)) * (U(0) - U(1))) / ((V(0) - V(1)) * (U(2) - U(3)) - (V(2) - V(3)) * (U(0) - U(1))))
-        ratioNum = ((U(0) - U(1)) * PCRz / (V(0) * U(1) - V(1) * U(0) + (V(0) - V(1)) * PCRz))
-        PCRh = (U(0) * (U(1) + PCRz) * (U(2) + PCRz) - U(2) * (U(0) + PCRz) * (U(1) + PCRz)) / ratioNum - (V(0) * (U(1) + PCRz) * (U(2) + PCRz) - V(2) * (U(0) + PCRz) * (U(1) + PCRz))
-        pcRHz = (U(0) * (U(1) + PCRz) * (U(2) + PCRz) - U(1) * (U(0) + PCRz) * (U(2) + PCRz))
-        ratioDen = (V(0) * (U(1) + PCRz) * (U(2) + PCRz) - V(1) * (U(0) + PCRz) * (U(2) + PCRz))
+        focalTanTilt = -(((V(0) * U(1) - V(1) * U(0)) * (U(2) - U(3)) - (V(2) * U(3) - V(3) * U(2)) * (U(0) - U(1))) / ((V(0) - V(1)) * (U(2) - U(3)) - (V(2) - V(3)) * (U(0) - U(1))))
+        ratioNum = ((U(0) - U(1)) * focalTanTilt / (V(0) * U(1) - V(1) * U(0) + (V(0) - V(1)) * focalTanTilt))
+        tiltLinear = (U(0) * (U(1) + focalTanTilt) * (U(2) + focalTanTilt) - U(2) * (U(0) + focalTanTilt) * (U(1) + focalTanTilt)) / ratioNum - (V(0) * (U(1) + focalTanTilt) * (U(2) + focalTanTilt) - V(2) * (U(0) + focalTanTilt) * (U(1) + focalTanTilt))
+        tiltConstant = (U(0) * (U(1) + focalTanTilt) * (U(2) + focalTanTilt) - U(1) * (U(0) + focalTanTilt) * (U(2) + focalTanTilt))
+        ratioDen = (V(0) * (U(1) + focalTanTilt) * (U(2) + focalTanTilt) - V(1) * (U(0) + focalTanTilt) * (U(2) + focalTanTilt))
         ' The side ratio of the rectangle enters only here, while breadth alone sets camHeight
         ' below.
-        PCRh = lengthcam / breadthcam * PCRh * (ratioNum / ratioDen)
-        pcRHz = pcRHz * (ratioNum / ratioDen)
+        tiltLinear = lengthcam / breadthcam * tiltLinear * (ratioNum / ratioDen)
+        tiltConstant = tiltConstant * (ratioNum / ratioDen)
         ' Focal length, pan and height all depend on the tilt, so it has to come first.
-        tiltAngle = tilt(PCRh, pcRHz)
-        focalLength = PCRz / Math.Tan(tiltAngle)
+        tiltAngle = tilt(tiltLinear, tiltConstant)
+        focalLength = focalTanTilt / Math.Tan(tiltAngle)
         panAngle = Math.Atan((U(0) - U(1)) * focalLength * Math.Tan(tiltAngle) / (Math.Sin(tiltAngle) * (V(0) * U(1) - V(1) * U(0) + (V(0) - V(1)) * focalLength * Math.Tan(tiltAngle))))
         'Real world translation
         'phi,yaw , focallength, camheight, gradient of ground take as 0(zero)
