@@ -251,7 +251,7 @@ Public Class frmspeedextrnew
     End Sub
 
     Private Sub OpenFileDialog1_FileOk(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles OpenFileDialog1.FileOk
-        FileOpen = (OpenFileDialog1.FileName)
+        FileOpen = OpenFileDialog1.FileName
 
         Dim s As String = FileOpen.Remove(FileOpen.Length - 3)
 
@@ -259,7 +259,7 @@ Public Class frmspeedextrnew
         Try
 
 
-            capturez = New Emgu.CV.Capture(OpenFileDialog1.FileName.ToString)
+            capturez = New Emgu.CV.Capture(OpenFileDialog1.FileName)
 
 
             capturez.SetCaptureProperty(CAP_PROP.CV_CAP_PROP_POS_FRAMES, 1)
@@ -281,14 +281,14 @@ Public Class frmspeedextrnew
                 strm.Close()
                 ' Reads every line except the last four, which are the "0" spacer, length, breadth
                 ' and the empty item left by the final newline.
-                For tempsnum = 0 To array.Length - 5
+                For lineIndex = 0 To array.Length - 5
 
 
-                    Dim splitline As String() = Split(array(tempsnum), ",")
+                    Dim splitline As String() = Split(array(lineIndex), ",")
                     Dim strv As New strData
                     strv.vehNo = CInt(Val(splitline(0)))
                     strv.frameNum = CInt(Val(splitline(1)))
-                    strv.vidTime = CDbl(Val(splitline(2)))
+                    strv.vidTime = Val(splitline(2))
                     strv.vehType = splitline(3)
                     strv.x = CInt(Val(splitline(4)))
                     strv.y = CInt(Val(splitline(5)))
@@ -296,8 +296,8 @@ Public Class frmspeedextrnew
                     dynArray.Add(strv)
                     vehNo = CInt(txtVehNo.Text)
                 Next
-                length = CDbl(Val(array(array.Length - 3)))
-                breadth = CDbl(Val(array(array.Length - 2)))
+                length = Val(array(array.Length - 3))
+                breadth = Val(array(array.Length - 2))
                 cmdGoTo.Enabled = True
                 cmdExport.Enabled = True
                 PictureBox1.Enabled = True
@@ -309,14 +309,14 @@ Public Class frmspeedextrnew
                     strm.Close()
                     ' The file ends with a newline, so the last split item is empty and is skipped
                     ' here.
-                    For tempsnum = 0 To array.Length - 2
-                        Dim splitline As String() = Split(array(tempsnum), ",")
+                    For lineIndex = 0 To array.Length - 2
+                        Dim splitline As String() = Split(array(lineIndex), ",")
 
                         Dim strv As New strSpeed
                         strv.vehNo = CInt(Val(splitline(0)))
                         strv.frameNum = CInt(Val(splitline(1)))
-                        strv.vidTime1 = CDbl(Val(splitline(2)))
-                        strv.vidTime2 = CDbl(Val(splitline(3)))
+                        strv.vidTime1 = Val(splitline(2))
+                        strv.vidTime2 = Val(splitline(3))
                         strv.vehType = splitline(4)
 
                         arrSpeed.Add(strv)
@@ -326,8 +326,6 @@ Public Class frmspeedextrnew
                         vehNo = CInt(txtVehNo.Text)
 
                     Next
-                    Dim splitline2 As String() = Split(array(array.Length - 1), ",")
-
                     pctBoxDisplay(0)
                     cmdGoTo.Enabled = True
                     cmdPause.Enabled = True
@@ -373,7 +371,7 @@ Public Class frmspeedextrnew
     End Sub
 
     Private Sub cmdSlow_Click(sender As Object, e As EventArgs) Handles cmdSlow.Click
-        Timer1.Interval = CInt(Val(Timer1.Interval) * 2)
+        Timer1.Interval = Timer1.Interval * 2
 
     End Sub
 
@@ -384,7 +382,7 @@ Public Class frmspeedextrnew
             MsgBox("Cannot increase the speed. Limit reached")
 
         Else
-            Timer1.Interval = CInt(Val(Timer1.Interval) / 2)
+            Timer1.Interval = CInt(Timer1.Interval / 2)
         End If
 
     End Sub
@@ -392,17 +390,13 @@ Public Class frmspeedextrnew
     Private Sub xy()
         Dim xyStructure As New strData
 
-        ' The screen cursor position is turned into the click point inside PictureBox1.
-        Dim pctBoxX As Double = PictureBox1.PointToClient(MousePosition).X
-        Dim pctBoxY As Double = PictureBox1.PointToClient(MousePosition).Y
-
-
         xyStructure.frameNum = frameNum
         xyStructure.vehNo = vehNo
         xyStructure.vidTime = CDbl(txtTime.Text)
         xyStructure.vehType = lstVehType.Text
-        xyStructure.x = pctBoxX
-        xyStructure.y = pctBoxY
+        ' The screen cursor position is turned into the click point inside PictureBox1.
+        xyStructure.x = PictureBox1.PointToClient(MousePosition).X
+        xyStructure.y = PictureBox1.PointToClient(MousePosition).Y
 
         dynArray.Add(xyStructure)
 
@@ -426,9 +420,9 @@ Public Class frmspeedextrnew
                 Dim s As String = InputBox("Enter the length and width of the proposed rectangle in 'L,B' ordered pair format", "Length and Breadth")
                 ' Length and breadth must share one unit. The exported speed is length per second
                 ' and is labelled m/s.
-                Dim sarray As Array = Split(s, ",")
-                length = sarray(0)
-                breadth = sarray(1)
+                Dim sides As Array = Split(s, ",")
+                length = sides(0)
+                breadth = sides(1)
             Catch ex As Exception
                 MsgBox("You did not enter the values in the specified format", MsgBoxStyle.Exclamation, "Error")
             End Try
@@ -498,16 +492,14 @@ Public Class frmspeedextrnew
 
             Dim array As Array = Split(arraystr, ",")
             If Val(array(1)) = clrframeNum Then
-                Dim xarray As Array
-                xarray = Split(vp.ToString(), ",")
                 ' Marks each point with a 4 by 6 pixel block ending at the point, cut at the
                 ' bitmap's edges. Only points whose frame equals clrframeNum are marked.
-                Dim k As Double = Max(Val(xarray(4)) - 3, 0)
-                Dim mn As Double = Val(xarray(4))
+                Dim k As Double = Max(Val(array(4)) - 3, 0)
+                Dim mn As Double = Val(array(4))
                 While k <= mn
-                    Dim l As Double = Max(Val(xarray(5)) - 5, 0)
+                    Dim l As Double = Max(Val(array(5)) - 5, 0)
 
-                    Dim mx As Double = Val(xarray(5))
+                    Dim mx As Double = Val(array(5))
 
                     While l <= mx
 
@@ -553,8 +545,8 @@ Public Class frmspeedextrnew
         For i = 0 To count
 
             s1 = dynArray(i)
-            X(i) = Int(s1.x)
-            Y(i) = Int(s1.y)
+            X(i) = s1.x
+            Y(i) = s1.y
         Next
         Dim g As Graphics = Graphics.FromImage(pic)
 
@@ -663,30 +655,30 @@ Public Class frmspeedextrnew
                alpha(ptX(0), ptX(1)) * alpha(ptX(1), ptX(3)) * beta(ptY(0), ptY(2)) * chi(ptX(2), ptY(2), ptX(3), ptY(3))))
 
 
-        ' x equals focalLength times Tan(tiltAngle); focalLength is derived from it below.
-        Dim x As Double = -1 * (((V(0) * U(1) - V(1) * U(0)) * (U(2) - U(3)) - _
+        ' focalTanTilt equals focalLength times Tan(tiltAngle); focalLength is derived from it below.
+        Dim focalTanTilt As Double = -1 * (((V(0) * U(1) - V(1) * U(0)) * (U(2) - U(3)) - _
         (V(2) * U(3) - V(3) * U(2)) * (U(0) - U(1))) / ((V(0) - V(1)) * (U(2) - U(3)) - _
         (V(2) - V(3)) * (U(0) - U(1))))
 
 
-        Dim temp3 As Double = (U(0) - U(1)) * x / (V(0) * U(1) - V(1) * U(0) + (V(0) - V(1)) * x)
+        Dim ratioNum As Double = (U(0) - U(1)) * focalTanTilt / (V(0) * U(1) - V(1) * U(0) + (V(0) - V(1)) * focalTanTilt)
 
-        Dim temp1 As Double = (U(0) * (U(1) + x) * (U(2) + x) - U(2) * (U(0) + x) * (U(1) + x)) / temp3 - _
-               (V(0) * (U(1) + x) * (U(2) + x) - V(2) * (U(0) + x) * (U(1) + x))
+        Dim tiltLinear As Double = (U(0) * (U(1) + focalTanTilt) * (U(2) + focalTanTilt) - U(2) * (U(0) + focalTanTilt) * (U(1) + focalTanTilt)) / ratioNum - _
+               (V(0) * (U(1) + focalTanTilt) * (U(2) + focalTanTilt) - V(2) * (U(0) + focalTanTilt) * (U(1) + focalTanTilt))
 
-        Dim temp2 As Double = U(0) * (U(1) + x) * (U(2) + x) - U(1) * (U(0) + x) * (U(2) + x)
+        Dim tiltConstant As Double = U(0) * (U(1) + focalTanTilt) * (U(2) + focalTanTilt) - U(1) * (U(0) + focalTanTilt) * (U(2) + focalTanTilt)
 
-        Dim temp4 As Double = V(0) * (U(1) + x) * (U(2) + x) - V(1) * (U(0) + x) * (U(2) + x)
+        Dim ratioDen As Double = V(0) * (U(1) + focalTanTilt) * (U(2) + focalTanTilt) - V(1) * (U(0) + focalTanTilt) * (U(2) + focalTanTilt)
 
-        ' temp1 and temp2 become the linear and constant coefficients of the quadratic in the sine
-        ' of the tilt solved by tilt.
-        temp1 = lengthcam / breadthcam * temp1 * (temp3 / temp4)
+        ' tiltLinear and tiltConstant become the linear and constant coefficients of the quadratic in
+        ' the sine of the tilt solved by tilt.
+        tiltLinear = lengthcam / breadthcam * tiltLinear * (ratioNum / ratioDen)
 
-        temp2 = temp2 * (temp3 / temp4)
+        tiltConstant = tiltConstant * (ratioNum / ratioDen)
 
-        tiltAngle = tilt(temp1, temp2)
+        tiltAngle = tilt(tiltLinear, tiltConstant)
 
-        focalLength = x / Tan(tiltAngle)
+        focalLength = focalTanTilt / Tan(tiltAngle)
 
         panAngle = Atan((U(0) - U(1)) * focalLength * _
         Tan(tiltAngle) / (Sin(tiltAngle) * (V(0) * U(1) - V(1) * U(0) + (V(0) - V(1)) * _
