@@ -117,7 +117,7 @@ Public Class frmCount
         FileOpen = OpenFileDialog1.FileName
         Dim stringMain As String = FileOpen.Remove(FileOpen.Length - 3)
         Try
-            capturez = New Capture(OpenFileDialog1.FileName.ToString())
+            capturez = New Capture(OpenFileDialog1.FileName)
             capturez.SetCaptureProperty(CAP_PROP.CV_CAP_PROP_POS_FRAMES, 1)
             Dim img As Image(Of Bgr, Byte) = capturez.RetrieveBgrFrame()
             PictureBox1.Image = img.ToBitmap
@@ -217,8 +217,8 @@ Public Class frmCount
         PictureBox1.Image = tmpBMP
     End Sub
     Private Sub cmdSlow_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdSlow.Click
-        Timer1.Interval = Val(Timer1.Interval) * 2
-        interval = Val(Timer1.Interval)
+        Timer1.Interval = Timer1.Interval * 2
+        interval = Timer1.Interval
     End Sub
     Private Sub cmdFast_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdFast.Click
         If Timer1.Interval = 1 Then
@@ -227,8 +227,8 @@ Public Class frmCount
         End If
         ' Interval starts at 16 and only doubles or halves, so it stays a power of two: 16, 8, 4,
         ' 2, 1. The check above stops it at 1, before halving would go below one millisecond.
-        Timer1.Interval = Val(Timer1.Interval) / 2
-        interval = Val(Timer1.Interval)
+        Timer1.Interval = Timer1.Interval / 2
+        interval = Timer1.Interval
     End Sub
     Private Sub PictureBox1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles PictureBox1.Click
         ' MousePosition is in screen coordinates, so it is turned into PictureBox coordinates.
